@@ -63,7 +63,8 @@ namespace LANNONOR.POTAApp
 
         public void ConstructURL()
         {
-            URL = "https://api.pota.app/spot/activator";
+            // The POTA_URL setting points the feed elsewhere (a local server); the fixed one otherwise.
+            URL = Environment.GetEnvironmentVariable("POTA_URL") ?? "https://api.pota.app/spot/activator";
         }
 
         private void TimerCallback(Object state)

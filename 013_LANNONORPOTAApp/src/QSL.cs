@@ -94,7 +94,8 @@ namespace LANNONOR.POTAApp
             Info = Info.Replace(" LOTW ONLY", "LOTWONLY");
             Info = Info.Replace(" ONLY LOTW", "LOTWONLY");
 
-            return Info;
+            // The leading space is dropped again, so GetViaFromQSLInfo finds a leading "BUREAU" as its first word.
+            return Info.Trim();
         }
 
         public static string FindVia(string Info)
