@@ -18,7 +18,7 @@ namespace Example
                 ifc.FLDigi.version(), ifc.LOGic.main.get_frequency(), ifc.Rig.get_mode(), ifc.LOGic.main.get_trx_state());
             Console.WriteLine("set_frequency returned {0}", ifc.LOGic.main.set_frequency(a.Length > 0 ? double.Parse(a[0], CultureInfo.InvariantCulture) : 7.035));
             ifc.Rig.set_mode(a.Length > 1 ? a[1] : "LSB");
-            Console.WriteLine("frequency={0} MHz mode={1} log frequency={2} kHz", ifc.LOGic.main.get_frequency(), ifc.Rig.get_mode(), ifc.LOGic.log.get_frequency());
+            Console.WriteLine("frequency={0} MHz mode={1} log frequency={2}", ifc.LOGic.main.get_frequency(), ifc.Rig.get_mode(), ifc.LOGic.log.get_frequency());
             string text = a.Length > 2 ? a[2] : "CQ CQ DE TEST";
             ifc.Text.add_tx(text);
             Console.WriteLine("add_tx: [{0}]", text);
