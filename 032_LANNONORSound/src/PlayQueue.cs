@@ -35,10 +35,11 @@ namespace LANNONOR.Sound
 
         public uint FileLength
         {
-            get { return _FileLength; }
+            get { return _FileLength + 8; }
             set
             {
-                _FileLength = value;
+                // The RIFF field holds the size of what follows it: the file less its first 8 bytes.
+                _FileLength = value - 8;
                 // DurationInBytes and FileLength stay one header size apart; setting either
                 // updates the other.
                 _DurationInBytes = value - (uint)Marshal.SizeOf(this);
@@ -63,7 +64,7 @@ namespace LANNONOR.Sound
             set
             {
                 _DurationInBytes = value;
-                _FileLength = value + (uint)Marshal.SizeOf(this);
+                _FileLength = value + (uint)Marshal.SizeOf(this) - 8;
             }
         }
 
@@ -286,7 +287,9 @@ namespace LANNONOR.Sound
             }
             set
             {
-                _paused = value;
+                // Set before the buffer stops and cleared after it plays again, so the waiting
+                // thread holds the clip (not ends it) for as long as it is paused.
+                if (value) _paused = true;
                 // Acts only while playing; otherwise the flag is just recorded.
                 if (_playing)
                 {
@@ -304,6 +307,7 @@ namespace LANNONOR.Sound
                             OnStartPlaying(); // notify the outside world
                     }
                 }
+                _paused = value;
             }
         }
         public int QueueCount
@@ -710,10 +714,12 @@ namespace LANNONOR.Sound
                     loadNext();
             }
             // Busy-waits until buffer A stops: it reached its end, Skip moved its cursor to the
-            // last byte, or Dump stopped it. The preload above runs first, so the next clip is
-            // ready while A is still sounding.
-            while (secondaryA.Status == BufferStatus.Playing)
+            // last byte, or Dump stopped it; a pause holds it. The preload above runs first, so
+            // the next clip is ready while A is still sounding.
+            while (secondaryA.Status == BufferStatus.Playing || (_paused && curSecondary == secondaryA))
             { }
+            if (EndThreadA != Thread.CurrentThread)
+                return; // Dump let go of this thread: it already ended the queue
             bool more;
             lock (bufferCountLock)
             {
@@ -733,8 +739,10 @@ namespace LANNONOR.Sound
                         // about to play.
                         curSecondary = secondaryB;
                     }
-                    // B may have been loaded before Mute was set, so its volume is forced to
-                    // silent here.
+                    // B may have been loaded before Volume, Pan or Mute was set, so it takes them
+                    // here.
+                    secondaryB.Volume = _volume;
+                    secondaryB.Pan = _pan;
                     if (_Mute)
                         secondaryB.Volume = -10000;
                     // This sleep is the Spacing gap between clips.
@@ -755,6 +763,8 @@ namespace LANNONOR.Sound
             {
                 if (OnStopPlaying != null) // notify the outside world
                     OnStopPlaying();
+                if (OnQueueDone != null)
+                    OnQueueDone();
                 // Resets all state so the next add starts a fresh queue on buffer A.
                 Dump();
             }
@@ -782,8 +792,10 @@ namespace LANNONOR.Sound
                     loadNext();
             }
             // Same hand-over as onCompletedA, with the roles of A and B swapped.
-            while (secondaryB.Status == BufferStatus.Playing)
+            while (secondaryB.Status == BufferStatus.Playing || (_paused && curSecondary == secondaryB))
             { }
+            if (EndThreadB != Thread.CurrentThread)
+                return; // Dump let go of this thread: it already ended the queue
             bool more;
             lock (bufferCountLock)
             {
@@ -802,6 +814,9 @@ namespace LANNONOR.Sound
                     Thread.Sleep(_spacing);
                     if (this.secondaryA != null)
                     {
+                        // A may have been loaded before Volume, Pan or Mute was set.
+                        secondaryA.Volume = _volume;
+                        secondaryA.Pan = _pan;
                         this.secondaryA.Play(0, PlayFlags.None);
                         // A may have been loaded before Mute was set, so its volume is forced to
                         // silent.
@@ -818,6 +833,8 @@ namespace LANNONOR.Sound
             {
                 if (OnStopPlaying != null) // notify the outside world
                     OnStopPlaying();
+                if (OnQueueDone != null)
+                    OnQueueDone();
                 Dump();
             }
         }
