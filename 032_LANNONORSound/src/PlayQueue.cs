@@ -262,10 +262,12 @@ namespace LANNONOR.Sound
                             _Mute = false;
                         }
                     }
-                    else
-                    {
-                        this._volume = -10000;
-                        this._Mute = true;
+                    else if (value != _Mute)
+                    {  // nothing playing: the volume is saved or restored for the next clip
+                        if (value)
+                            unMuteVolume = this._volume;
+                        this._volume = value ? -10000 : unMuteVolume;
+                        this._Mute = value;
                     }
                 }
             } 

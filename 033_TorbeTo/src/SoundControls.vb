@@ -300,6 +300,12 @@ Partial Public Class SoundControls
         End Set
     End Property
 
+    ''' <summary>
+    ''' The same as setting LANNONORSoundObj, for hosts that cannot assign an object to a property.
+    ''' </summary>
+    Public Sub SetLANNONORSoundObj(ByVal value As Object)
+        LANNONORSoundObj = value
+    End Sub
 
 #End Region
 
@@ -462,6 +468,21 @@ Partial Public Class SoundControls
         ' volume and -100 to 100 for pan.
         TrackBarVolume.Value = config.Volume
         TrackBarPan.Value = config.Pan
+        IsConfigRead = True
+    End Sub
+
+    ''' <summary>
+    ''' Writes the sliders and the chosen device back, once loadSetup has named the file and section.
+    ''' </summary>
+    Private Sub saveSetup()
+        If Not IsConfigRead Then Return
+        config.Volume = TrackBarVolume.Value
+        config.Pan = TrackBarPan.Value
+        If Not _LANNONORSoundObj Is Nothing AndAlso comboboxDevice.SelectedIndex >= 0 Then
+            Dim di As PlayQueue.PlayDeviceInfo = CType(_LANNONORSoundObj.PlayDevices(comboboxDevice.SelectedIndex), PlayQueue.PlayDeviceInfo)
+            If di.DriverGUID IsNot Nothing Then config.DeviceGUID = New Guid(di.DriverGUID)
+        End If
+        config.WriteKeysToConfig()
     End Sub
     ''' <summary>
     ''' The status arrives as a string name. Transport buttons are enabled only between queue start

@@ -4,6 +4,9 @@ Public Class Win32
     ''' 537 is 0x0219; the wParam of this message carries the DBT_ codes below.
     ''' </summary>
     Public Const WM_DEVICECHANGE As Integer = 537
+    Public Const WM_CREATE As Integer = &H1
+    Public Const WM_DESTROY As Integer = &H2
+    Public Const WM_SETFOCUS As Integer = &H7
     Public Const DBT_DEVICEARRIVAL As Integer = &H8000
     Public Const DBT_DEVICEREMOVECOMPLETE As Integer = &H8004
 
