@@ -173,7 +173,7 @@ namespace LANNONOR.ComPort
                     }
                     else if (p.Stopbits != Stopbits)
                     {
-                        _errorMsg = string.Format("Error setting baud rate of {0} for {1}. Port already open with baud of to {2}.", Stopbits, portname, p.Stopbits);
+                        _errorMsg = string.Format("Error setting stop bits of {0} for {1}. Port already open with stop bits of {2}.", Stopbits, portname, p.Stopbits);
                         return false;
                     }
                 }

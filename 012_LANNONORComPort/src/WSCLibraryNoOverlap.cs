@@ -564,9 +564,9 @@ namespace LANNONOR.ComPort
 
 			// On timeout, whatever is already queued is still read and returned. TimedOut is then
 			// true whenever fewer than cnt bytes came back.
+			_timedOut = false;
 			if (wwsc_h.SioRxWait(_port.HardwarePortNumber, cnt, _port.ReadTimeout) == SioTimeout)
 			{
-				_timedOut = false;
 				if (wwsc_h.SioRxQue(_port.HardwarePortNumber) == 0)
 				{
 					if (Log)

@@ -1,0 +1,14 @@
+namespace LANNONOR.ComPort
+{
+    /// <summary>
+    /// The control line a user keys. The callers spell "none" three ways; all are the one value.
+    /// </summary>
+    public enum SerialLines
+    {
+        none = 0,
+        None = none,
+        NONE = none,
+        DTR = 1,
+        RTS = 2
+    }
+}
