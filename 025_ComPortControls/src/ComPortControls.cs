@@ -174,7 +174,7 @@ namespace ComPortControls
     {
         private string _ToolTipTitle = "Com port error";
 
-        private LANNONOR.ToolTip.ManualToolTip.ttIconType _ToolTipIconType = LANNONOR.ToolTip.ManualToolTip.ttIconType.Stop;
+        private LANNONOR.ToolTip.ManualToolTip.ttIconType _ToolTipIconType = LANNONOR.ToolTip.ManualToolTip.ttIconType.TTIconError;
 
         private string _errorMsg = string.Empty;
 
@@ -255,7 +255,7 @@ namespace ComPortControls
             }
         }
 
-        [DefaultValue(LANNONOR.ToolTip.ManualToolTip.ttIconType.Stop)]
+        [DefaultValue(LANNONOR.ToolTip.ManualToolTip.ttIconType.TTIconError)]
         public LANNONOR.ToolTip.ManualToolTip.ttIconType ToolTipIconType
         {
             get
