@@ -91,7 +91,7 @@ namespace LANNONOR.LOGic
                     return SerialLines.DTR;
                 else if (key == new setTuneDelegate(keyIO.key_rts))
                     return SerialLines.RTS;
-                return SerialLines.NONE;
+                return SerialLines.none;
             }
         }
 
@@ -111,7 +111,7 @@ namespace LANNONOR.LOGic
                     else if (ptt == new setPTTDelegate(pttIO.key_rts))
                         return SerialLines.RTS;
                 }
-                return SerialLines.NONE;
+                return SerialLines.none;
             }
         }
 
@@ -232,7 +232,7 @@ namespace LANNONOR.LOGic
                 pttIO = null;
             }
 
-            if (!String.IsNullOrEmpty(keyPortName) && keyLine != SerialLines.NONE)
+            if (!String.IsNullOrEmpty(keyPortName) && keyLine != SerialLines.none)
             {
                 keyPooledPort = new Pool();
                 keyPooledPort.Setup(keyPortName, 0, 0, "Keyer (" + keyLine.ToString() + ")",
@@ -253,7 +253,7 @@ namespace LANNONOR.LOGic
                     throw new Exception("Invalid value passed to keyLine");
             }
 
-            if (!String.IsNullOrEmpty(pttPortName) && pttLine != SerialLines.NONE)
+            if (!String.IsNullOrEmpty(pttPortName) && pttLine != SerialLines.none)
             {
                 pttPooledPort = new Pool();
                 if (!pttPooledPort.Setup(pttPortName, 0, 0, "Keyer PTT (" + pttLine.ToString() + ")",

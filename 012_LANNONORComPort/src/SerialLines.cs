@@ -6,8 +6,6 @@ namespace LANNONOR.ComPort
     public enum SerialLines
     {
         none = 0,
-        None = none,
-        NONE = none,
         DTR = 1,
         RTS = 2
     }

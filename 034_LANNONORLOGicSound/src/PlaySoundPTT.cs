@@ -27,7 +27,7 @@ namespace LANNONOR.LOGic.Sound {
                     if (pttdelegate == pttIO.key_dtr) return SerialLines.DTR;
                     if (pttdelegate == pttIO.key_rts) return SerialLines.RTS;
                 }
-                return SerialLines.None;
+                return SerialLines.none;
             }
         }
 
@@ -73,9 +73,9 @@ namespace LANNONOR.LOGic.Sound {
             }
             pttIO = null;
 
-            // An empty port name or SerialLines.None leaves PTT unconfigured: no port, no relays,
+            // An empty port name or SerialLines.none leaves PTT unconfigured: no port, no relays,
             // and setting PTT only records the value.
-            if (! string.IsNullOrEmpty(pttPortName) && pttLine != SerialLines.None) {
+            if (! string.IsNullOrEmpty(pttPortName) && pttLine != SerialLines.none) {
                 pttPooledPort = new LANNONOR.ComPort.Pool();
                 pttPooledPort.Setup(pttPortName, 0, 0, "Voice PTT (" + pttLine.ToString() + ")",
                     pttLine == SerialLines.DTR,
