@@ -21,7 +21,7 @@ static int x_failed;
 
 static int on_x_error(Display *d, XErrorEvent *e) { (void)d; (void)e; x_failed = 1; return 0; }
 
-/* Handles may arrive as 32-bit integers (VB Integer), so only the low word names the window. */
+/* Handles may arrive as 32-bit integers (VB Integer), so only the low 32 bits name the window. */
 static Window xwin(HWND h) { return (Window)(h & 0xffffffffu); }
 
 /* Runs one query against the X server with errors caught rather than fatal. */
