@@ -2,8 +2,9 @@
 // sound device here: a buffer "plays" in real time (its status is Playing until the clip's length
 // has passed; Stop, and the end, leave the cursor where playing stopped), and what it played, with its volume and pan applied, is mixed
 // into one WAV file (44100 Hz, 16 bit, stereo unless a primary buffer set another format) on a
-// timeline that starts at the first Play, so the gaps between clips are there too. The file is
-// named by the DIRECTSOUND_WAV environment variable; unset, nothing is written.
+// timeline that starts at the first sound, so the gaps between clips are there too. The file is
+// named by the DIRECTSOUND_WAV environment variable (read at each write: another name starts a new
+// recording); unset, nothing is written.
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
@@ -316,6 +317,7 @@ namespace SlimDX.DirectSound
         private static readonly Stopwatch clock = Stopwatch.StartNew();
         private static long origin = -1;
         private static WaveFormat outFormat;
+        private static string outFile;
         private static short[] samples = new short[0];
         private static int frames;
 
@@ -329,10 +331,13 @@ namespace SlimDX.DirectSound
                 return;
             lock (clock)
             {
-                if (origin < 0)
-                {
+                if (origin < 0 || file != outFile)
+                {   // the first sound, or the setting names another file: a new recording
                     origin = at;
                     outFormat = deviceFormat;
+                    outFile = file;
+                    frames = 0;
+                    samples = new short[0];
                 }
                 int rate = outFormat.SamplesPerSecond, ch = outFormat.Channels;
                 long first = (long)Math.Round((double)(at - origin) / Stopwatch.Frequency * rate);
