@@ -717,8 +717,10 @@ namespace LANNONOR.Sound
             }
             // Busy-waits until buffer A stops: it reached its end, Skip moved its cursor to the
             // last byte, or Dump stopped it; a pause holds it. The preload above runs first, so
-            // the next clip is ready while A is still sounding.
-            while (secondaryA.Status == BufferStatus.Playing || (_paused && curSecondary == secondaryA))
+            // the next clip is ready while A is still sounding. The status is read again after
+            // the flag, as Paused sets the flag before it stops the buffer and clears it after
+            // it plays the buffer again.
+            while (secondaryA.Status == BufferStatus.Playing || (_paused && EndThreadA == Thread.CurrentThread) || secondaryA.Status == BufferStatus.Playing)
             { }
             if (EndThreadA != Thread.CurrentThread)
                 return; // Dump let go of this thread: it already ended the queue
@@ -794,7 +796,7 @@ namespace LANNONOR.Sound
                     loadNext();
             }
             // Same hand-over as onCompletedA, with the roles of A and B swapped.
-            while (secondaryB.Status == BufferStatus.Playing || (_paused && curSecondary == secondaryB))
+            while (secondaryB.Status == BufferStatus.Playing || (_paused && EndThreadB == Thread.CurrentThread) || secondaryB.Status == BufferStatus.Playing)
             { }
             if (EndThreadB != Thread.CurrentThread)
                 return; // Dump let go of this thread: it already ended the queue

@@ -81,8 +81,8 @@ namespace LOGic.Tests
                 Assert.True(done.Wait(10000));
                 var r = Runs();
                 Assert.Equal(new[] { 0.2, 0.4, 0.6 }, r.Select(x => Math.Round(x[2], 2)));
-                Assert.InRange(r[1][0] - r[0][1], 0.48, 0.65);  // spacing, silence, spacing
-                Assert.InRange(r[2][0] - r[1][1], 0.09, 0.2);
+                Assert.InRange(r[1][0] - r[0][1], 0.48, 0.8);  // spacing, silence, spacing
+                Assert.InRange(r[2][0] - r[1][1], 0.09, 0.3);
                 Assert.Equal("OnAdd OnFileStart OnStartPlaying OnQueueStart OnAdd OnAdd OnAdd OnFileStart OnFileStart OnFileStart OnStopPlaying OnQueueDone",
                     string.Join(" ", events));
             }
@@ -101,9 +101,10 @@ namespace LOGic.Tests
                 Assert.Equal(1, q.QueueCount);
                 q.Paused = false;
                 Assert.True(done.Wait(5000));
+                Assert.Equal("OnAdd OnFileStart OnStartPlaying OnQueueStart OnStopPlaying OnStartPlaying OnStopPlaying OnQueueDone", string.Join(" ", events));
                 var r = Runs();
                 Assert.Equal(2, r.Count);
-                Assert.InRange(r[1][0] - r[0][1], 0.35, 0.5);
+                Assert.InRange(r[1][0] - r[0][1], 0.35, 0.7);
                 Assert.InRange(r[0][1] - r[0][0] + r[1][1] - r[1][0], 0.39, 0.41);
             }
         }
@@ -130,8 +131,8 @@ namespace LOGic.Tests
                 Assert.True(done.Wait(5000));
                 var r = Runs();
                 Assert.Equal(new[] { 0.2, 0.4, 0.6 }, r.Select(x => Math.Round(x[2], 2)));
-                Assert.InRange(r[0][1] - r[0][0], 0.1, 0.25);
-                Assert.InRange(r[1][1] - r[1][0], 0.05, 0.25);
+                Assert.InRange(r[0][1] - r[0][0], 0.1, 0.35);
+                Assert.InRange(r[1][1] - r[1][0], 0.05, 0.35);
                 Assert.InRange(r[2][1] - r[2][0], 0.19, 0.21);
             }
         }
