@@ -343,8 +343,12 @@ Private Sub UserControl_LostFocus(ByVal sender As Object, ByVal e As System.Even
     Private Sub spnWPM_ValueChanged(ByVal sender As LANNONORWindowsControls.TrackBarSpinner, ByVal value As Decimal) Handles spnWPM.ValueChanged
         If Not _MorseObj Is Nothing Then
             _MorseObj.Elements.WPM = Me.spnWPM.Value
+            ' A new range moves a Farnsworth WPM outside it to its end, and that spinner's handler
+            ' then writes it to the generator: the generator's Farnsworth is kept over it.
+            Dim farnsworth As Double = _MorseObj.Elements.Farnsworth
             spnFansworthWPM.Minimum = Me.spnWPM.Value
             spnFansworthWPM.Maximum = CInt(Me.spnWPM.Value * 3)
+            _MorseObj.Elements.Farnsworth = farnsworth
             spnFansworthWPM.Value = _MorseObj.Elements.FarnsworthWPM
             spnFarnsworthPercent.Value = _MorseObj.Elements.Farnsworth
         End If
