@@ -10,14 +10,14 @@ namespace Example
     {
         /// <summary>
         /// cw PORT "TEXT" [WPM [DTR|RTS [PTTPORT DTR|RTS]]]: a CWKeyboard keying PORT's line
-        /// (default DTR) with PTT on PTTPORT (default PORT's RTS), at WPM (default the
+        /// (default DTR) with PTT on PTTPORT's line (default PORT's other line), at WPM (default the
         /// keyboard's); Add(TEXT), then every event with its time until OnFinish.
         /// </summary>
         static void Cmd_cw(string[] a)
         {
             var keyLine = a.Length > 3 ? (SerialLines)Enum.Parse(typeof(SerialLines), a[3]) : SerialLines.DTR;
             string pttPort = a.Length > 5 ? a[4] : a[0];
-            var pttLine = a.Length > 5 ? (SerialLines)Enum.Parse(typeof(SerialLines), a[5]) : SerialLines.RTS;
+            var pttLine = a.Length > 5 ? (SerialLines)Enum.Parse(typeof(SerialLines), a[5]) : keyLine == SerialLines.DTR ? SerialLines.RTS : SerialLines.DTR;
             var cw = new CWKeyboard();
             var clock = Stopwatch.StartNew();
             var finished = new ManualResetEvent(false);
