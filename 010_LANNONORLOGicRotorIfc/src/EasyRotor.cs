@@ -14,7 +14,7 @@ namespace LANNONOR.LOGic.RotorIfc
     [ClassInterface(ClassInterfaceType.AutoDual)]
     [Guid("DF3B022E-CA8D-42EF-A397-E639C33DA82C")]
     [ComVisible(true)]
-    internal class EasyRotor : HyGain_DCU1
+    public class EasyRotor : HyGain_DCU1
     {
         /// <summary>
         /// The reply is read as exactly four characters, and the first one is skipped before the

@@ -76,10 +76,11 @@ namespace LANNONOR.LOGic.RotorIfc
         {
             // Replies end in CR, so each complete reply raises one DataReceived call.
             pooledPort.Library.DataReceivedEventPacketTerminator = "\r";
-            pooledPort.Library.RThreshold = 1;
-            
             pooledPort.Library.DataReceived += 
                 new LANNONOR.ComPort.Library.delDataReceived(Library_DataReceived);
+            
+            // The handler goes first: the receive loop RThreshold starts ends at once without one.
+            pooledPort.Library.RThreshold = 1;
 
             return;
         }
