@@ -25,9 +25,9 @@ namespace LANNONOR.LOGic.RotorIfc
         /// </summary>
         internal override void Aim(double deg)
         {
-            // Undoes the reverse and offset that the base added, so the target is in the caller's
-            // frame, e.g. deg 100, reversed, offset 10 gives -90.
-            this.target = deg - (this.IsReverse ? 180 : 0) - Offset;            
+            // Kept in the rotor frame, as _Read's result is, which the base turns back with the
+            // reverse and offset.
+            this.target = deg;            
         }
 
         /// <summary>
