@@ -10,9 +10,15 @@ namespace LOGic.Tests
     /// <summary>Each test plays the rotor at the far end of a Pty (COM51-57).</summary>
     public class RotorTests
     {
+        // own threads, not the pool's: its few threads are all blocked while the tests wait
+        static Task<T> Start<T>(Func<T> f)
+        {
+            return Task.Factory.StartNew(f, TaskCreationOptions.LongRunning);
+        }
+
         static string Expect(Pty pty, int count)
         {
-            var t = Task.Run(() => pty.Receive(count));
+            var t = Start(() => pty.Receive(count));
             Assert.True(t.Wait(5000), "nothing sent");
             return t.Result;
         }
@@ -39,11 +45,11 @@ namespace LOGic.Tests
                     Assert.Equal(-999, rotor.Read());
                 else
                 {
-                    var read = Task.Run(() => rotor.Read());
+                    var read = Start(() => rotor.Read());
                     Assert.Equal("AI1;", Expect(pty, 4));
                     pty.Send(reply);
                     Assert.Equal(93, await read);
-                    read = Task.Run(() => rotor.Read());     // no reply
+                    read = Start(() => rotor.Read());     // no reply
                     Assert.Equal("AI1;", Expect(pty, 4));
                     Assert.Equal(-999, await read);
                 }
@@ -63,7 +69,7 @@ namespace LOGic.Tests
             {
                 if (longPath) rotor.Aim_Long(deg, offset); else rotor.Aim_Short(deg, offset);
                 Assert.Equal("AP1" + raw + ";AM1;", Expect(pty, 11));
-                var read = Task.Run(() => rotor.Read());
+                var read = Start(() => rotor.Read());
                 Expect(pty, 4);
                 pty.Send(raw + ";");
                 Assert.Equal(readBack, await read);
