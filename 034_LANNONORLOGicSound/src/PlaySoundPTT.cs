@@ -48,7 +48,7 @@ namespace LANNONOR.LOGic.Sound {
 
         private PttEventRelay oEv;
         private Pool pttPooledPort;
-        private SerialPort pttComPort;
+        private IPort pttComPort;
         private setPTTDelegate pttdelegate;
         private keyHardwareIO pttIO;
         private bool _PTT = false;
@@ -82,7 +82,7 @@ namespace LANNONOR.LOGic.Sound {
                     pttLine == SerialLines.RTS,
                     false);
 
-                pttComPort = pttPooledPort.Library.port;
+                pttComPort = pttPooledPort.Library.Port;
 
                 pttIO = new keyHardwareIO();
                 pttIO.ComPort = pttComPort;

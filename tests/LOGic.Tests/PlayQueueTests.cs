@@ -10,7 +10,9 @@ using Xunit;
 namespace LOGic.Tests
 {
     /// <summary>032's queue, heard through the DirectSound stand-in's WAV file (44100 Hz stereo):
-    /// the clips are constant levels, so each sounding run in the file is one clip.</summary>
+    /// the clips are constant levels, so each sounding run in the file is one clip. The file's
+    /// setting is the process's, so the classes that play sound run one at a time.</summary>
+    [Collection("DirectSound")]
     public class PlayQueueTests
     {
         string wav = Path.GetTempFileName();
