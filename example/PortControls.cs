@@ -33,12 +33,12 @@ namespace Example
             if (a.Length > 0)
             {
                 port.PortName = a[0];
-                Console.WriteLine("PortName = {0} -> PortName=\"{1}\" ErrorMsg=\"{2}\"", a[0], port.PortName, port.ErrorMsg);
+                Console.WriteLine("PortName = {0} -> PortName=\"{1}\" ErrorMsg=\"{2}\" tooltip=\"{3}\"", a[0], port.PortName, port.ErrorMsg, port.ToolTip.TipText);
             }
             for (int n = 2; n < a.Length; n++)
             {
                 port.SelectedIndex = int.Parse(a[n]);
-                Console.WriteLine("SelectedIndex = {0} -> PortName=\"{1}\" ErrorMsg=\"{2}\"", a[n], port.PortName, port.ErrorMsg);
+                Console.WriteLine("SelectedIndex = {0} -> PortName=\"{1}\" ErrorMsg=\"{2}\" tooltip=\"{3}\"", a[n], port.PortName, port.ErrorMsg, port.ToolTip.TipText);
             }
             Application.DoEvents();
             Console.WriteLine("selections: port=\"{0}\" line={1}", port.PortName, line.Value);

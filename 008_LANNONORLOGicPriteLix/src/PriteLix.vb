@@ -251,6 +251,9 @@ Public Class PriteLix
         Dim pool As New LANNONOR.ComPort.Pool
         pool.LoadPortInfo()
         SoundControls1.init()
+        ' The sound controls hand their saved volume and device to the sound object when it is
+        ' set, so the object set before init is handed over again now that they are read.
+        SoundControls1.SetLANNONORSoundObj(SoundControls1.LANNONORSoundObj)
         config.SetConfigurationFileName(_ConfigFileName)
         config.SetConfigurationSection(_ConfigSection)
         config.ReadKeysFromConfig()

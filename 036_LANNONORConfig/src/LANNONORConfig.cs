@@ -76,12 +76,19 @@ namespace LANNONOR.Config
             if (readOnly)
                 return;
             var section = new List<string>();
+            var own = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
             foreach (FieldInfo f in Fields())
+            {
+                own.Add(f.Name);
                 AddKey(section, f.Name, f.GetValue(this));
+            }
             foreach (PropertyInfo p in Properties())
+            {
+                own.Add(p.Name);
                 AddKey(section, p.Name, p.GetValue(this, null));
+            }
             string[] lines = File.Exists(fileName) ? File.ReadAllLines(fileName) : new string[0];
-            File.WriteAllLines(fileName, ReplaceSection(lines, Section, section));
+            File.WriteAllLines(fileName, ReplaceSection(lines, Section, section, own));
         }
 
         private string Section
@@ -186,19 +193,25 @@ namespace LANNONOR.Config
             return keys;
         }
 
-        private static List<string> ReplaceSection(string[] lines, string section, List<string> keys)
+        /// <summary>The section rewritten with these keys; keys of the section that belong to
+        /// another class (two settings classes can share a section) are kept.</summary>
+        private static List<string> ReplaceSection(string[] lines, string section, List<string> keys, HashSet<string> own)
         {
             var result = new List<string>();
+            var others = new List<string>();
             bool inSection = false;
             foreach (string line in lines)
             {
                 string name;
                 if (IsHeader(line, out name))
                     inSection = String.Equals(name, section, StringComparison.OrdinalIgnoreCase);
+                else if (inSection && line.IndexOf('=') > 0 && !own.Contains(line.Substring(0, line.IndexOf('=')).Trim()))
+                    others.Add(line);
                 if (!inSection)
                     result.Add(line);
             }
             result.Add("[" + section + "]");
+            result.AddRange(others);
             result.AddRange(keys);
             return result;
         }

@@ -1,6 +1,6 @@
 // Stand-in for vbAccelerator's IconComboBox (vbAccelerator.Components.Controls), which is not
 // served: a ComboBox whose items carry sub-items shown in columns of the drop-down. Only the
-// members that 025 ComPortControls uses.
+// members that 025 ComPortControls and 008's designer use.
 using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
@@ -47,6 +47,21 @@ namespace vbAccelerator.Components.Controls
 
         public List<IconComboBoxColumn> Columns { get; } = new List<IconComboBoxColumn>();
 
+        public enum DrawingStyle { Standard = 0 }
+
+        // Settings 008's designer makes. They are kept; the drawing below is the one its values
+        // ask for: standard border and highlight, the whole row highlighted, no icons (no
+        // ImageList, none in the text box), no indented items, no auto-completion. GridLines
+        // draws a line between the columns.
+        public bool AutoComplete { get; set; }
+        public DrawingStyle BorderStyle { get; set; }
+        public DrawingStyle HighlightStyle { get; set; }
+        public bool FullRowSelect { get; set; } = true;
+        public bool GridLines { get; set; }
+        public ImageList ImageList { get; set; }
+        public int IndentationSize { get; set; } = 16;
+        public bool TextBoxIcon { get; set; }
+
         public new IconComboItem SelectedItem
         {
             get { return (IconComboItem)base.SelectedItem; }
@@ -71,6 +86,8 @@ namespace vbAccelerator.Components.Controls
                     TextRenderer.DrawText(e.Graphics, text, Font, new Rectangle(x, e.Bounds.Y, Columns[c].ColumnWidth, e.Bounds.Height), e.ForeColor,
                         TextFormatFlags.Left | TextFormatFlags.VerticalCenter | TextFormatFlags.EndEllipsis);
                     x += Columns[c].ColumnWidth;
+                    if (GridLines && !edit)
+                        e.Graphics.DrawLine(SystemPens.ControlLight, x - 1, e.Bounds.Top, x - 1, e.Bounds.Bottom - 1);
                 }
             }
             e.DrawFocusRectangle();
