@@ -92,11 +92,10 @@ namespace LANNONOR.LOGic.WorldMap
 
                 do
                 {
-                    // _formRef was set before the thread started, so this loop exits after the
-                    // first sleep and does not wait for the form to be shown.
+                    // Waits until the form thread has made the window, which Invoke needs.
                     System.Threading.Thread.Sleep(10);
                 }
-                while (_formRef == null);
+                while (!_formRef.IsHandleCreated);
             }
             else
             {

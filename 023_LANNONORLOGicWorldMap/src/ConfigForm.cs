@@ -361,7 +361,7 @@ namespace LANNONOR.LOGic.WorldMap
             // Eighty percent of MaxDx, converted to km, keeps the first sample inside the map
             // radius. For example, a MaxDx of 5000 mi gives 4000 mi, about 6437 km. The spotter is
             // placed at the map centre.
-            LANNONOR.LOGic.LatLon ll = w.LatLonAtDestination(315, c.MaxDx * Constants.KM_PER_MI * .8);
+            LANNONOR.LOGic.LatLon ll = w.LatLonAtDestination(315, c.MaxDx * LANNONOR.Constants.KM_PER_MI * .8);
             sr.Lat = ll.Lat;
             sr.Lon = ll.Lon;
             sr.Freq = 7.055;

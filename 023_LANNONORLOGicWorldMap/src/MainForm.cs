@@ -609,7 +609,7 @@ namespace LANNONOR.LOGic.WorldMap
             if (dxy <= 12437.565315561991)
             {
                 if (myConfig.DXInKM)
-                    dxy *= Constants.KM_PER_MI;
+                    dxy *= LANNONOR.Constants.KM_PER_MI;
 
                 txtDX.Text = ((int)dxy).ToString() + (myConfig.DXInKM ? " km" : " mi");
                 txtBearing.Text = Brg.ToString() + "°"; // display Easterly
@@ -830,8 +830,8 @@ namespace LANNONOR.LOGic.WorldMap
         protected override void Dispose(bool disposing)
         {
             this.suntimer.Enabled = false;
-            backgroundBuffer.Dispose();
-            displayBuffer.Dispose();
+            backgroundBuffer?.Dispose();
+            displayBuffer?.Dispose();
             base.Dispose(disposing);
         }
 
@@ -988,7 +988,7 @@ namespace LANNONOR.LOGic.WorldMap
         private System.Windows.Forms.Button btnClear;
         private System.Windows.Forms.Button btnHelp;
         private System.Windows.Forms.Timer timer1;
-        string CACHEFILENAME = Directory.GetCurrentDirectory() + "\\tmp\\MapCache.png";
+        string CACHEFILENAME = Path.Combine(Directory.GetCurrentDirectory(), "tmp", "MapCache.png");
 
         private void btnClear_Click(object sender, EventArgs e)
         {

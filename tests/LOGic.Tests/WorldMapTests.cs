@@ -1,0 +1,136 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using LANNONOR.LOGic.WorldMap;
+using Xunit;
+
+namespace LOGic.Tests
+{
+    public class WorldMapTests
+    {
+        static MainForm Open()
+        {
+            File.Delete("WorldMap.config");
+            var f = new MainForm();
+            f.Show();
+            return f;
+        }
+
+        static spotRec Spot(string call, string band, double spotByLat = 51)
+        {
+            return new spotRec { Call = call, Band = band, Freq = 14.025, ActualMode = "CW", Lat = 35, Lon = 139,
+                SpotByCall = "G4X", SpotByLat = spotByLat, SpotByLon = 0, time = DateTime.UtcNow,
+                Comment = "", Location = "JA", SpotByLocation = "G" };
+        }
+
+        static void Raise(Control c, string on, MouseButtons b, int x, int y)
+        {
+            typeof(Control).GetMethod(on, BindingFlags.NonPublic | BindingFlags.Instance)
+                .Invoke(c, new object[] { new MouseEventArgs(b, 1, x, y, 0) });
+        }
+
+        static string[] Shown(MainForm f)
+        {
+            return f.spotQueue.Values.Where(s => s.spotRef.Visible).Select(s => s.Call).ToArray();
+        }
+
+        [Fact]
+        public void SpotQueueShowsNewestMaxSpotsOfCurrentBandAndDropsOldestPast200()
+        {
+            using (MainForm f = Open())
+            {
+                f.myConfig.MaxSpots = 3;
+                f.myConfig.ShowCurrentBandOnly = true;
+                foreach (var s in new[] { Spot("A", "20M"), Spot("B", "40M"), Spot("C", "20M", -999), Spot("D", "20M") })
+                    f.addSpot(s);
+                f.CurrentBand = "20M";
+                Assert.Equal(new[] { "A", "C", "D" }, Shown(f));
+                Assert.Null(f.spotQueue[2].spotByRef);
+                Assert.False(f.spotQueue[1].spotByRef.Visible);
+                f.CurrentBand = " ";
+                Assert.Equal(new[] { "B", "C", "D" }, Shown(f));
+
+                spot first = f.spotQueue[0].spotRef;
+                for (int i = 0; i < 196; i++)
+                    f.addSpot(Spot("X" + i, "20M"));
+                Assert.True(f.picture1.Controls.Contains(first));
+                f.addSpot(Spot("Y", "20M"));
+                Assert.Equal(200, f.spotQueue.Count);
+                Assert.False(f.spotQueue.ContainsKey(0));
+                Assert.False(f.picture1.Controls.Contains(first));
+
+                string rig = null;
+                f.Callback.SetRig += (fr, tx, m) => rig = fr + " " + m;
+                f.myConfig.SetRig = true;
+                Raise(f.spotQueue[3].spotRef, "OnMouseUp", MouseButtons.Left, 1, 1);
+                Assert.Equal("14.025 CW", rig);
+            }
+        }
+
+        [Fact]
+        public void MouseShowsDistanceAndBearingFromHomeAndClickTurnsRotor()
+        {
+            using (MainForm f = Open())
+            {
+                PictureBox pic = f.picture1;
+                Control dx = f.Controls["txtDX"], brg = f.Controls["txtBearing"];
+                int cx = pic.Width / 2, cy = pic.Height / 2;
+                Raise(pic, "OnMouseMove", MouseButtons.None, cx + 100, cy);
+                Assert.Equal("90°", brg.Text);
+                Assert.Equal((int)(100 * f.milesPerScreenPixel) + " mi", dx.Text);
+                f.myConfig.DXInKM = true;
+                Raise(pic, "OnMouseMove", MouseButtons.None, cx, cy + 100);
+                Assert.Equal("180°", brg.Text);
+                Assert.Equal((int)(100 * f.milesPerScreenPixel * 1.60933) + " km", dx.Text);
+                Raise(pic, "OnMouseMove", MouseButtons.None, pic.Width - 1, pic.Height - 1);
+                Assert.Equal("180°", brg.Text);
+
+                string rotor = "";
+                f.Callback.SetRotor += d => rotor += "short " + d;
+                f.Callback.SetRotorLong += d => rotor += " long " + d;
+                Raise(pic, "OnMouseUp", MouseButtons.Left, 0, 0);
+                Assert.Equal("", rotor);
+                f.myConfig.SetRotor = true;
+                Raise(pic, "OnMouseUp", MouseButtons.Left, 0, 0);
+                Raise(pic, "OnMouseUp", MouseButtons.Right, 0, 0);
+                Assert.Equal("short 180 long 180", rotor);
+            }
+        }
+
+        [Fact]
+        public void SetupOkKeepsSettingsInWorldMapConfigAndCancelRestoresThem()
+        {
+            MainForm f = Open();
+            Func<ConfigForm, string, Control> find = (c, n) => c.Controls.Find(n, true)[0];
+            using (var setup = new ConfigForm { Owner = f })
+            {
+                setup.Show();
+                Assert.NotNull(find(setup, "grayLineFillColor").Controls.OfType<Panel>().Single().BackgroundImage);
+                ((CheckBox)find(setup, "chkDXinKm")).Checked = true;
+                ((NumericUpDown)find(setup, "maxSpots")).Value = 7;
+                ((Button)find(setup, "btnOK")).PerformClick();
+                setup.Close();
+            }
+            using (var setup = new ConfigForm { Owner = f })
+            {
+                setup.Show();
+                ((NumericUpDown)find(setup, "maxSpots")).Value = 9;
+                Assert.Equal(9, f.myConfig.MaxSpots);
+                ((Button)find(setup, "btnCancel")).PerformClick();
+                setup.Close();
+            }
+            Assert.Equal(7, f.myConfig.MaxSpots);
+            f.Close();
+            f.Dispose();
+
+            using (var next = new MainForm())
+            {
+                var kept = new MapConfig(next);
+                Assert.True(kept.DXInKM);
+                Assert.Equal(7, kept.MaxSpots);
+            }
+        }
+    }
+}
