@@ -84,6 +84,8 @@ namespace LANNONOR.LOGic.WorldMap
 
                 // Run the form in STAThread!!
                 t.SetApartmentState(ApartmentState.STA);
+                // The message loop never ends by itself, so it must not keep the host process alive.
+                t.IsBackground = true;
 
                 //Start the thread
                 t.Start();
@@ -92,10 +94,10 @@ namespace LANNONOR.LOGic.WorldMap
 
                 do
                 {
-                    // Waits until the form thread has made the window, which Invoke needs.
+                    // Waits until the form thread owns the window, so that Invoke runs there, after Load.
                     System.Threading.Thread.Sleep(10);
                 }
-                while (!_formRef.IsHandleCreated);
+                while (!_formRef.InvokeRequired);
             }
             else
             {

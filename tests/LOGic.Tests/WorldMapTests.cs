@@ -8,6 +8,7 @@ using Xunit;
 
 namespace LOGic.Tests
 {
+    [Collection("map windows")]
     public class WorldMapTests
     {
         static MainForm Open()
@@ -67,6 +68,21 @@ namespace LOGic.Tests
                 Raise(f.spotQueue[3].spotRef, "OnMouseUp", MouseButtons.Left, 1, 1);
                 Assert.Equal("14.025 CW", rig);
             }
+        }
+
+        [Fact]
+        public void HostCallsReachTheFormThread()
+        {
+            File.Delete("WorldMap.config");
+            var host = new COMServer();
+            host.RunForm(true);
+            host.Draw(51.5, -0.1);
+            host.AddSpot(Spot("A", "20M"));
+            int count = 0;
+            host.FormRef.Invoke(new Action(() => count = host.FormRef.spotQueue.Count));
+            host.Dispose();
+            Assert.Equal(1, count);
+            Assert.Equal(51.5, new MapConfig(new MainForm()).LatHere);
         }
 
         [Fact]
