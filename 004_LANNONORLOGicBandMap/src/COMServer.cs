@@ -47,12 +47,14 @@ namespace LANNONOR.LOGic.BandMap
                 // Windows Forms needs a single-threaded apartment, and it must be set before
                 // Start.
                 t.SetApartmentState(ApartmentState.STA);
+                // The message loop never ends by itself, so it must not keep the host process alive.
+                t.IsBackground = true;
                 t.Start();
                
                 do
                 {
                     Thread.Sleep(10);
-                } while (_formRef == null);
+                } while (!_formRef.InvokeRequired);
                 Callback = _formRef.bandMap1.Callback;
             }
             else
@@ -94,7 +96,7 @@ namespace LANNONOR.LOGic.BandMap
                 // the form thread.
                 _formRef.BeginInvoke(new MethodInvoker(delegate {
                     _formRef.bandMap1.addSpot(new Spot(sr));
-                }), sr);
+                }));
             }
         }
 

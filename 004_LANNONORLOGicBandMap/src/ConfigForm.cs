@@ -42,7 +42,7 @@ namespace LANNONOR.LOGic.BandMap
       callingControl.ParentForm.TopMost = chkTopMost.Checked;
       // Minutes back to whole seconds, truncated: 1.5 gives 90.
       c.SpotRetentionSeconds = (int)(spnRetention.Value * 60);
-      c.WriteKeysToConfig("BandMap.Config");
+      c.WriteKeysToConfig("BandMap.config");
     }
     
     private void tabPage2_Enter(object sender, EventArgs e)

@@ -21,7 +21,7 @@ namespace LANNONOR.LOGic.BandMap
       set {
         _status = value;
         
-        lblFulfilled.Visible = (_status == AwardStatus.Confirmed);
+        lblFulfilled.Visible = (_status == AwardStatus.Fulfilled);
         lblRequested.Visible = (_status == AwardStatus.Requested);
         lblWorked.Visible = (_status == AwardStatus.Worked);
         lblUnworked.Visible = (_status == AwardStatus.Unworked);

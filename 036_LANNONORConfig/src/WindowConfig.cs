@@ -4,8 +4,8 @@ using System.Windows.Forms;
 namespace LANNONOR.Config
 {
     /// <summary>
-    /// Keeps a form's bounds in a settings file, in a section named after the form's class, so
-    /// several forms can share one file. The saved bounds are restored when this is made.
+    /// Keeps a form's bounds and always-on-top in a settings file, in a section named after the
+    /// form's class, so several forms can share one file. They are restored when this is made.
     /// </summary>
     public class WindowConfig
     {
@@ -15,6 +15,7 @@ namespace LANNONOR.Config
             public int Top;
             public int Width;
             public int Height;
+            public bool TopMost;
         }
 
         private readonly Form form;
@@ -27,14 +28,17 @@ namespace LANNONOR.Config
             bounds.SetConfigurationSection(form.GetType().Name);
             Rectangle r = form.Bounds;
             bounds.Left = r.Left; bounds.Top = r.Top; bounds.Width = r.Width; bounds.Height = r.Height;
+            bounds.TopMost = form.TopMost;
             bounds.ReadKeysFromConfig();
             form.Bounds = new Rectangle(bounds.Left, bounds.Top, bounds.Width, bounds.Height);
+            form.TopMost = bounds.TopMost;
         }
 
         public void Save()
         {
             Rectangle r = form.WindowState == FormWindowState.Normal ? form.Bounds : form.RestoreBounds;
             bounds.Left = r.Left; bounds.Top = r.Top; bounds.Width = r.Width; bounds.Height = r.Height;
+            bounds.TopMost = form.TopMost;
             bounds.WriteKeysToConfig();
         }
     }

@@ -8,7 +8,7 @@ using Xunit;
 
 namespace LOGic.Tests
 {
-    [Collection("map windows")]
+    [Collection("CurrentDirectory")]
     public class WorldMapTests
     {
         static MainForm Open()
