@@ -84,6 +84,8 @@ namespace LANNONOR.LOGic.WorldMap
 
                 // Run the form in STAThread!!
                 t.SetApartmentState(ApartmentState.STA);
+                // The message loop never ends by itself, so it must not keep the host process alive.
+                t.IsBackground = true;
 
                 //Start the thread
                 t.Start();
@@ -92,11 +94,10 @@ namespace LANNONOR.LOGic.WorldMap
 
                 do
                 {
-                    // _formRef was set before the thread started, so this loop exits after the
-                    // first sleep and does not wait for the form to be shown.
+                    // Waits until the form thread owns the window, so that Invoke runs there, after Load.
                     System.Threading.Thread.Sleep(10);
                 }
-                while (_formRef == null);
+                while (!_formRef.InvokeRequired);
             }
             else
             {
