@@ -47,6 +47,8 @@ namespace LANNONOR.LOGic.License
             SetConfigurationFileName(licFile[0]);
             SetConfigurationSection("License");
             ReadKeysFromConfig();
+            // LicenseValid is the key check's result below, never a value from the file.
+            LicenseValid = false;
 
             Callsigns = Callsigns.Trim();
             Callsign = Callsigns.Split(',')[0];

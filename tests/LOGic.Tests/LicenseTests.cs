@@ -52,6 +52,12 @@ namespace LOGic.Tests
             Assert.Equal("20190301", l.LicenseIssued);
             Assert.Equal(new DateTime(2030, 12, 31), l.ExpiresDate);
             Assert.False(l.LicenseValid);
+            Assert.False(InTempDir(dir =>
+            {
+                File.WriteAllLines(Path.Combine(dir, "x.license"), new[] { "[License]", "Callsigns=G3ZZZ",
+                    "UpdatesThrough=20200301", "LicenseValid=True" });
+                return new License();
+            }).LicenseValid);
         }
 
         [Fact]
