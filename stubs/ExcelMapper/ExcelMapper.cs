@@ -21,7 +21,7 @@ namespace ExcelMapper
             Configuration = new ExcelImporterConfiguration();
         }
 
-        public IExcelDataReader Reader { get; }
+        internal IExcelDataReader Reader { get; }
         public ExcelImporterConfiguration Configuration { get; }
 
         /// <summary>Moves to the next sheet of the workbook (the first one on the first call).</summary>
@@ -137,16 +137,10 @@ namespace ExcelMapper
 
         internal void SetValue(object instance, IExcelDataReader reader)
         {
+            // 021 maps string properties only; an empty or missing cell gives null.
             object cell = ColumnIndex < reader.FieldCount ? reader.GetValue(ColumnIndex) : null;
-            object value;
-            if (cell == null || (cell is string && (string)cell == ""))
-                value = null;
-            else if (_property.PropertyType == typeof(string))
-                value = Convert.ToString(cell, CultureInfo.InvariantCulture);
-            else
-                value = Convert.ChangeType(cell, Nullable.GetUnderlyingType(_property.PropertyType) ?? _property.PropertyType, CultureInfo.InvariantCulture);
-            if (value != null || !_property.PropertyType.IsValueType)
-                _property.SetValue(instance, value);
+            string value = Convert.ToString(cell, CultureInfo.InvariantCulture);
+            _property.SetValue(instance, value == "" ? null : value);
         }
     }
 
