@@ -35,11 +35,7 @@ namespace CookComputing.XmlRpc
         public XmlRpcFaultException(int faultCode, string faultString)
             : base("Server returned a fault exception: [" + faultCode + "] " + faultString)
         {
-            FaultCode = faultCode;
-            FaultString = faultString;
         }
-        public int FaultCode { get; private set; }
-        public string FaultString { get; private set; }
     }
 
     public static class XmlRpcProxyGen
@@ -132,8 +128,6 @@ namespace CookComputing.XmlRpc
                     sb.Append("<i4>").Append(((int)a).ToString(CultureInfo.InvariantCulture)).Append("</i4>");
                 else if (a is double)
                     sb.Append("<double>").Append(((double)a).ToString("R", CultureInfo.InvariantCulture)).Append("</double>");
-                else if (a is bool)
-                    sb.Append("<boolean>").Append((bool)a ? "1" : "0").Append("</boolean>");
                 else if (a is byte[])
                     sb.Append("<base64>").Append(Convert.ToBase64String((byte[])a)).Append("</base64>");
                 else

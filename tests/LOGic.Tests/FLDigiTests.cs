@@ -105,8 +105,7 @@ namespace LOGic.Tests
             replies["log.get_call"] = replies["main.get_frequency"] = "<fault><value><struct><member><name>faultCode</name><value><i4>-1</i4></value></member>"
                 + "<member><name>faultString</name><value>log.get_call: no</value></member></struct></value></fault>";
             var f = Assert.Throws<XmlRpcFaultException>(() => ifc.Log.get_call());
-            Assert.Equal(-1, f.FaultCode);
-            Assert.Equal("log.get_call: no", f.FaultString);
+            Assert.Contains("[-1] log.get_call: no", f.Message);
 
             ifc.TrapServerErrors = true;
             Assert.Null(ifc.Log.get_call());
