@@ -20,7 +20,7 @@ namespace SlimDX.DirectSound
     [Flags]
     public enum BufferFlags
     {
-        None = 0, PrimaryBuffer = 0x1, GlobalFocus = 0x8000,
+        PrimaryBuffer = 0x1, GlobalFocus = 0x8000,
         ControlPan = 0x40, ControlVolume = 0x80, ControlPositionNotify = 0x100
     }
 
@@ -33,7 +33,7 @@ namespace SlimDX.DirectSound
 
     public class DirectSoundException : SlimDXException
     {
-        public DirectSoundException(string name, string message) : base(new Result(-1, name), message) { }
+        public DirectSoundException(string name, string message) : base(new Result(name), message) { }
 
         internal static void Fail(string name, string message)
         {
@@ -46,7 +46,6 @@ namespace SlimDX.DirectSound
     {
         public string Description { get; internal set; }
         public Guid DriverGuid { get; internal set; }
-        public string ModuleName { get; internal set; }
     }
 
     public class DeviceCollection : ReadOnlyCollection<DeviceInformation>
@@ -76,8 +75,8 @@ namespace SlimDX.DirectSound
         {
             return new DeviceCollection(new[]
             {
-                new DeviceInformation { Description = "Primary Sound Driver", DriverGuid = Guid.Empty, ModuleName = "" },
-                new DeviceInformation { Description = "Speakers (WAV file stand-in)", DriverGuid = SpeakersGuid, ModuleName = "wavfile" }
+                new DeviceInformation { Description = "Primary Sound Driver", DriverGuid = Guid.Empty },
+                new DeviceInformation { Description = "Speakers (WAV file stand-in)", DriverGuid = SpeakersGuid }
             });
         }
 
@@ -95,7 +94,7 @@ namespace SlimDX.DirectSound
 
         public Result SetCooperativeLevel(IntPtr windowHandle, CooperativeLevel level)
         {
-            return new Result(0, "DS_OK");
+            return new Result("DS_OK");
         }
 
         public void Dispose()
