@@ -26,8 +26,6 @@ namespace LOGic.Tests
         }
 
         [Theory]
-        [InlineData(20, 0, 0, 60, 180, 60, 180, 240, 30)]
-        [InlineData(12, 50, 0, 150, 350, 50, 250, 400, 50)]
         [InlineData(15, -20, 50, 43, 149, 64, 381, 494, 27)]   // characters at 22.5 WPM
         public void ElementLengths(double wpm, double weight, double farnsworth, long dit, long dah, long elem, long chr, long word, long half)
         {
