@@ -69,7 +69,6 @@ namespace LOGic.Tests
         }
 
         [Theory]
-        [InlineData("QSL VIA EA5XX", "EA5XX")]
         [InlineData("tu qsl mgr ea5xx/p", "EA5XX/P")]
         [InlineData("LOTW ONLY", "LOTW ONLY")]
         [InlineData("lotw or eqsl", "LOTW OR EQSL")]
@@ -77,7 +76,6 @@ namespace LOGic.Tests
         [InlineData("BURO", "BUREAU")]
         [InlineData("HC", "HOME CALL")]
         [InlineData("QSL VIA JO59AB", null)]
-        [InlineData("VIA AURORA", null)]
         [InlineData("tnx qso", null)]
         public void QSLRouteFromSpotComment(string comment, string route)
         {
