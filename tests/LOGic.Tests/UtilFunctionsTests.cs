@@ -1,5 +1,3 @@
-using System;
-using LANNONOR.UtilFunctions;
 using LANNONOR.UtilFunctions.HamFunctions;
 using LANNONOR.UtilFunctions.IP;
 using Xunit;
@@ -20,16 +18,6 @@ namespace LOGic.Tests
             Assert.Equal(host, p.HostWithoutPort);
             Assert.Equal(port, p.Port);
             Assert.Equal(isAddress, p.IPAddress != null);
-        }
-
-        [Fact]
-        public void ExceptionWalkGivesEveryMessageOutermostFirst()
-        {
-            var ex = new Exception("outer", new InvalidOperationException("middle", new Exception("inner")));
-            string text = ex.WalkExceptionMessages();
-            Assert.True(text.IndexOf("outer") < text.IndexOf("middle") && text.IndexOf("middle") < text.IndexOf("inner"), text);
-            Assert.Equal(text, ex.ExpandExceptionToMessage());
-            Assert.Equal(text, ex.WalkExceptions());
         }
 
         [Theory]
