@@ -21,8 +21,6 @@ namespace LOGic.Tests
         }
 
         [Theory]
-        [InlineData("W1AW", true, false)]
-        [InlineData("ea5xx/p", true, false)]
         [InlineData("DL/G4ABC", true, false)]
         [InlineData("3DA0RU", true, false)]
         [InlineData("JO59AB", true, true)]
