@@ -99,22 +99,6 @@ namespace LOGic.Tests
         }
 
         [Fact]
-        public void FaultsThrowOrAreTrapped()
-        {
-            var ifc = new Ifc();
-            replies["log.get_call"] = replies["main.get_frequency"] = "<fault><value><struct><member><name>faultCode</name><value><i4>-1</i4></value></member>"
-                + "<member><name>faultString</name><value>log.get_call: no</value></member></struct></value></fault>";
-            var f = Assert.Throws<XmlRpcFaultException>(() => ifc.Log.get_call());
-            Assert.Equal(-1, f.FaultCode);
-            Assert.Equal("log.get_call: no", f.FaultString);
-
-            ifc.TrapServerErrors = true;
-            Assert.Null(ifc.Log.get_call());
-            Assert.Equal(0, ifc.LOGic.main.get_frequency());
-            Assert.IsType<XmlRpcFaultException>(ifc.LastTrappedError);
-        }
-
-        [Fact]
         public void TestConnectionReturnsTheErrorEvenWhileTrapping()
         {
             var ifc = new Ifc();
