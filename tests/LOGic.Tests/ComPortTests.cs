@@ -162,9 +162,9 @@ namespace LOGic.Tests
                     pty.Send("AB\r\nCD\r\nE");
                     Thread.Sleep(300);
                     pty.Send("F\r\n");
-                    Thread.Sleep(300);
+                    for (int n = 0; n < 100 && got.Count < 3; n++) Thread.Sleep(50);
                     lib.RThreshold = 0;
-                    Thread.Sleep(2200);     // the receive loop checks RThreshold every 2 s
+                    Thread.Sleep(3500);     // the receive loop checks RThreshold every 2 s
 
                     lib.DataReceivedEventBinary = true;
                     lib.DataReceivedEventBinaryPacketTerminator = 0x0D;
@@ -172,7 +172,7 @@ namespace LOGic.Tests
                     pty.Send("\x01\x0D\x02");
                     Thread.Sleep(300);
                     pty.Send("\x03\x0D");
-                    Thread.Sleep(300);
+                    for (int n = 0; n < 100 && got.Count < 5; n++) Thread.Sleep(50);
                     lock (got) Assert.Equal(new[] { "01", "02-03", "AB", "CD", "EF" }, got.OrderBy(s => s, StringComparer.Ordinal));
                 }
                 finally
