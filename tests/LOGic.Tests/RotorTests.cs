@@ -138,7 +138,8 @@ namespace LOGic.Tests
                 rotor.Aim_Short(190, 0);           // 10 in the rotor's frame
                 Thread.Sleep(100);
                 rotor.Poll = true;
-                Thread.Sleep(2500);
+                for (int n = 0; n < 200 && headings.Count < 2; n++) Thread.Sleep(50);
+                Thread.Sleep(1500);                // one more poll, at the target: no event
                 rotor.Poll = false;
                 lock (headings) Assert.Equal(new double[] { 185, 190 }, headings);
             }
