@@ -1,5 +1,6 @@
 using System.Windows.Forms;
 using ComPortControls;
+using LANNONOR.ComPort;
 using vbAccelerator.Components.Controls;
 using Xunit;
 
@@ -36,6 +37,20 @@ namespace LOGic.Tests
                 Assert.StartsWith("Previous choice COM63 was deselected because it is now in an error state.", port.ErrorMsg);
                 Assert.Equal(port.ErrorMsg, port.ToolTip.TipText);
             }
+        }
+
+        [Fact]
+        public void PromptLinePicksOneLine()
+        {
+            var line = new PromptLine();
+            int changes = 0;
+            line.SelectionChanged += (s, e) => changes++;
+            line.Value = SerialLines.DTR;
+            line.Value = SerialLines.RTS;
+            Assert.Equal(SerialLines.RTS, line.Value);
+            line.Value = SerialLines.none;
+            Assert.Equal(SerialLines.none, line.Value);
+            Assert.Equal(4, changes);
         }
     }
 }

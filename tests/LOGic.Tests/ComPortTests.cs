@@ -5,7 +5,6 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using System.Threading;
-using ComPortControls;
 using LANNONOR.ComPort;
 using Xunit;
 
@@ -180,20 +179,6 @@ namespace LOGic.Tests
                     pool.Dispose();
                 }
             }
-        }
-
-        [Fact]
-        public void PromptLinePicksOneLine()
-        {
-            var line = new PromptLine();
-            int changes = 0;
-            line.SelectionChanged += (s, e) => changes++;
-            line.Value = SerialLines.DTR;
-            line.Value = SerialLines.RTS;
-            Assert.Equal(SerialLines.RTS, line.Value);
-            line.Value = SerialLines.none;
-            Assert.Equal(SerialLines.none, line.Value);
-            Assert.Equal(4, changes);
         }
     }
 }
