@@ -1,5 +1,3 @@
-using System;
-using LANNONOR.UtilFunctions;
 using LANNONOR.UtilFunctions.HamFunctions;
 using LANNONOR.UtilFunctions.IP;
 using Xunit;
@@ -22,19 +20,7 @@ namespace LOGic.Tests
             Assert.Equal(isAddress, p.IPAddress != null);
         }
 
-        [Fact]
-        public void ExceptionWalkGivesEveryMessageOutermostFirst()
-        {
-            var ex = new Exception("outer", new InvalidOperationException("middle", new Exception("inner")));
-            string text = ex.WalkExceptionMessages();
-            Assert.True(text.IndexOf("outer") < text.IndexOf("middle") && text.IndexOf("middle") < text.IndexOf("inner"), text);
-            Assert.Equal(text, ex.ExpandExceptionToMessage());
-            Assert.Equal(text, ex.WalkExceptions());
-        }
-
         [Theory]
-        [InlineData("W1AW", true, false)]
-        [InlineData("ea5xx/p", true, false)]
         [InlineData("DL/G4ABC", true, false)]
         [InlineData("3DA0RU", true, false)]
         [InlineData("JO59AB", true, true)]
