@@ -1,7 +1,7 @@
 namespace LANNONOR.ComPort
 {
     /// <summary>
-    /// The control line a user keys. The callers spell "none" three ways; all are the one value.
+    /// The control line a user keys.
     /// </summary>
     public enum SerialLines
     {
