@@ -23,8 +23,9 @@ namespace LANNONOR.LOGic.BandMap
     public BandMap()
     {
       InitializeComponent();
-      // Made first, so it has spotID 0 and its Age stays 0.
       rigRecord = new Spot(new spotRec { Call = "", Band = "", ActualMode = "", AwardBandModeStatus = AwardStatus.NotApplicable });
+      // spotID 0 keeps its Age at 0, in a band map made later in the process too.
+      rigRecord.spotID = 0;
       Tuner = new Tuner(MyConfig);
       spots.Add(rigRecord);
       dgv.DataSource = spots;
