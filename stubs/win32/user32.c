@@ -3,7 +3,7 @@
  * A WinForms handle under Mono names an X11 window, so placement, client size and screen points
  * are read from the X server. The tooltip window calls are a plain stand-in: no tip is drawn. */
 #include <stdint.h>
-#include <stdlib.h>
+#include <pthread.h>
 #include <X11/Xlib.h>
 
 typedef int BOOL;
@@ -17,6 +17,7 @@ typedef struct {
 } WINDOWPLACEMENT;
 
 static Display *dpy;
+static pthread_mutex_t dpy_lock = PTHREAD_MUTEX_INITIALIZER;
 static int x_failed;
 
 static int on_x_error(Display *d, XErrorEvent *e) { (void)d; (void)e; x_failed = 1; return 0; }
@@ -28,14 +29,19 @@ static Window xwin(HWND h) { return (Window)(h & 0xffffffffu); }
 typedef int (*xquery)(Window w, void *out);
 static BOOL with_x(HWND h, xquery q, void *out)
 {
-    if (!dpy && !(dpy = XOpenDisplay(NULL)))
-        return 0;
-    XErrorHandler old = XSetErrorHandler(on_x_error);
-    x_failed = 0;
-    int ok = q(xwin(h), out);
-    XSync(dpy, False);
-    XSetErrorHandler(old);
-    return ok && !x_failed;
+    /* One caller at a time: the connection and the error flag are shared. */
+    pthread_mutex_lock(&dpy_lock);
+    int ok = 0;
+    if (dpy || (dpy = XOpenDisplay(NULL))) {
+        XErrorHandler old = XSetErrorHandler(on_x_error);
+        x_failed = 0;
+        ok = q(xwin(h), out);
+        XSync(dpy, False);
+        XSetErrorHandler(old);
+        ok = ok && !x_failed;
+    }
+    pthread_mutex_unlock(&dpy_lock);
+    return ok;
 }
 
 /* The client area is the part of the named window that its ancestors leave visible (Mono sizes a
@@ -136,11 +142,7 @@ BOOL SetWindowPos(HWND hWnd, HWND hWndInsertAfter, int X, int Y, int cx, int cy,
  * events are sent here. */
 void *RegisterDeviceNotification(void *hRecipient, void *NotificationFilter, unsigned int Flags)
 {
-    return malloc(1);
+    return (void *)__atomic_add_fetch(&next_window, 1, __ATOMIC_RELAXED);
 }
 
-BOOL UnregisterDeviceNotification(void *Handle)
-{
-    free(Handle);
-    return 1;
-}
+BOOL UnregisterDeviceNotification(void *Handle) { return 1; }
