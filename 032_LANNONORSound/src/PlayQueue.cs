@@ -720,7 +720,9 @@ namespace LANNONOR.Sound
             // the next clip is ready while A is still sounding. The status is read again after
             // the flag, as Paused sets the flag before it stops the buffer and clears it after
             // it plays the buffer again.
-            while (secondaryA.Status == BufferStatus.Playing || (_paused && EndThreadA == Thread.CurrentThread) || secondaryA.Status == BufferStatus.Playing)
+            // The buffer started with is held here, as Dump nulls the field on its own thread.
+            SecondarySoundBuffer playing = secondaryA;
+            while ((playing != null && playing.Status == BufferStatus.Playing) || (_paused && EndThreadA == Thread.CurrentThread) || (playing != null && playing.Status == BufferStatus.Playing))
             { }
             if (EndThreadA != Thread.CurrentThread)
                 return; // Dump let go of this thread: it already ended the queue
@@ -735,27 +737,29 @@ namespace LANNONOR.Sound
             if (more)
             {
                 this.EndWaitForEndThreadB();
-                if (this.secondaryB != null)
+                // Held here, as Dump can dispose and null the field on its own thread.
+                SecondarySoundBuffer next = this.secondaryB;
+                if (next != null)
                 {
                     lock (bufferCountLock)
                     {
                         // Switched under the lock so Volume, Pan, Mute and Skip act on the buffer
                         // about to play.
-                        curSecondary = secondaryB;
+                        curSecondary = next;
                     }
                     // B may have been loaded before Volume, Pan or Mute was set, so it takes them
                     // here.
-                    secondaryB.Volume = _volume;
-                    secondaryB.Pan = _pan;
+                    next.Volume = _volume;
+                    next.Pan = _pan;
                     if (_Mute)
-                        secondaryB.Volume = -10000;
+                        next.Volume = -10000;
                     // This sleep is the Spacing gap between clips.
                     Thread.Sleep(_spacing);
                     // Checked again because Dump can dispose and null the buffers during the
                     // sleep.
-                    if (this.secondaryB != null)
+                    if (this.secondaryB == next)
                     {
-                        this.secondaryB.Play(0, PlayFlags.None);
+                        next.Play(0, PlayFlags.None);
                         if (OnFileStart != null) // notify the outside world
                             OnFileStart();
                         CreateWaitForEndThreadB();
@@ -796,7 +800,9 @@ namespace LANNONOR.Sound
                     loadNext();
             }
             // Same hand-over as onCompletedA, with the roles of A and B swapped.
-            while (secondaryB.Status == BufferStatus.Playing || (_paused && EndThreadB == Thread.CurrentThread) || secondaryB.Status == BufferStatus.Playing)
+            // The buffer started with is held here, as Dump nulls the field on its own thread.
+            SecondarySoundBuffer playing = secondaryB;
+            while ((playing != null && playing.Status == BufferStatus.Playing) || (_paused && EndThreadB == Thread.CurrentThread) || (playing != null && playing.Status == BufferStatus.Playing))
             { }
             if (EndThreadB != Thread.CurrentThread)
                 return; // Dump let go of this thread: it already ended the queue
@@ -809,23 +815,24 @@ namespace LANNONOR.Sound
             if (more)
             {
                 this.EndWaitForEndThreadA();
-                if (this.secondaryA != null)
+                SecondarySoundBuffer next = this.secondaryA;
+                if (next != null)
                 {
                     lock (bufferCountLock)
                     {
-                        curSecondary = secondaryA;
+                        curSecondary = next;
                     }
                     Thread.Sleep(_spacing);
-                    if (this.secondaryA != null)
+                    if (this.secondaryA == next)
                     {
                         // A may have been loaded before Volume, Pan or Mute was set.
-                        secondaryA.Volume = _volume;
-                        secondaryA.Pan = _pan;
-                        this.secondaryA.Play(0, PlayFlags.None);
+                        next.Volume = _volume;
+                        next.Pan = _pan;
+                        next.Play(0, PlayFlags.None);
                         // A may have been loaded before Mute was set, so its volume is forced to
                         // silent.
                         if (_Mute)
-                            secondaryA.Volume = -10000;
+                            next.Volume = -10000;
                         if (OnFileStart != null) // notify the outside world
                             OnFileStart();
                         CreateWaitForEndThreadA();

@@ -140,6 +140,22 @@ namespace LOGic.Tests
         }
 
         [Fact]
+        public void DumpWhileAClipPlaysLeavesTheEndThreadAlive()
+        {
+            string clip = ClipFile(0.3, 300);
+            using (var q = Open())
+                for (int i = 0; i < 300; i++)     // the end thread's wait races Dump's release
+                {
+                    q.AddFile(clip);
+                    q.AddFile(clip);
+                    Thread.Sleep(20);
+                    q.Dump();
+                }
+            Thread.Sleep(100);                   // an exception there stops the test host
+            Assert.Equal(300, events.Count(e => e == "OnQueueDone"));
+        }
+
+        [Fact]
         public void VolumeAndPanMapToAttenuationOfEachClip()
         {
             using (var q = Open())
