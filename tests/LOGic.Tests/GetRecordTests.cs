@@ -47,6 +47,17 @@ namespace LOGic.Tests
         }
 
         [Fact]
+        public void ValuesQuotedForVfpAreReadAsStrings()
+        {
+            using (var db = new TempLogDatabase(Rows + @"INSERT INTO Lists (Field_Name, Value, Descr) VALUES ('COMMENT', 'HELLO', 'a'), ('NOTE', 'A""B''C', 'b');"))
+            {
+                var g = new GetRecord { LogDataDataSource = db.Path, DataDataSource = db.Path };
+                Assert.Equal("a", g.Lists("comment", "hello").Descr);   // "COMMENT" also names a column
+                Assert.Equal("b", g.Lists("note", "a\"b'c").Descr);     // quoted [A"B'C]
+            }
+        }
+
+        [Fact]
         public void LogDataSourceWithNoDatabaseGivesTheMessage()
         {
             using (var db = new TempLogDatabase(Rows))
