@@ -1,8 +1,10 @@
 /* Stands in for user32.dll (Windows API): the functions that 014 ManualToolTip, 029 WindowPlacement
  * and 033 Win32.vb declare. Built as libuser32.so, which Mono loads for DllImport("user32.dll").
  * A WinForms handle under Mono names an X11 window, so placement, client size and screen points
- * are read from the X server. The tooltip window calls are a plain stand-in: no tip is drawn. */
+ * are read from the X server. A tooltip window (tooltips_class32) is an X11 window of its own that
+ * shows its title and text, one line each, at the tracked screen point. */
 #include <stdint.h>
+#include <string.h>
 #include <pthread.h>
 #include <X11/Xlib.h>
 
@@ -124,22 +126,156 @@ BOOL GetClientRect(HWND hWnd, RECT *lpRect) { return with_x(hWnd, q_client_rect,
 BOOL GetWindowPlacement(HWND hWnd, WINDOWPLACEMENT *lpwndpl) { return with_x(hWnd, q_placement, lpwndpl); }
 BOOL ClientToScreen(HWND hWnd, POINT *lpPoint) { return with_x(hWnd, q_to_screen, lpPoint); }
 
-/* Tooltip window calls: each created window gets a handle of its own; messages are accepted. */
-static HWND next_window = 0x10000;
+/* Tooltip windows: the handle is the id of an override-redirect X11 window; each has a slot here
+ * with what the messages gave it. Only the messages that 014 ManualToolTip sends do anything. */
+#define WM_USER 0x400
+enum { TTM_ACTIVATE = WM_USER + 1, TTM_ADDTOOLA = WM_USER + 4, TTM_UPDATETIPTEXTA = WM_USER + 12,
+       TTM_TRACKACTIVATE = WM_USER + 17, TTM_TRACKPOSITION = WM_USER + 18,
+       TTM_SETTIPBKCOLOR = WM_USER + 19, TTM_SETTIPTEXTCOLOR = WM_USER + 20, TTM_SETTITLEA = WM_USER + 32,
+       TTM_ADDTOOL = WM_USER + 50, TTM_UPDATETIPTEXT = WM_USER + 57 };
+
+/* TOOLINFO as 014 declares it: 32-bit handles, the text an ANSI string (014 passes ANSI text with
+ * the W message numbers too). */
+typedef struct {
+    unsigned int cbSize, uFlags, hwnd, uId;
+    RECT rect;
+    unsigned int hinst;
+    const char *lpszText;
+    int lParam;
+} TOOLINFO;
+
+static struct tip {
+    Window w;
+    int x, y, shown;
+    unsigned int bk, text_color; /* COLORREF 0x00BBGGRR */
+    char title[128], text[512];
+} tips[256];
+static XFontStruct *font;
+
+/* The slot of window w, or a free one for w = 0. */
+static struct tip *tip_of(Window w)
+{
+    for (int i = 0; i < (int)(sizeof tips / sizeof *tips); i++)
+        if (tips[i].w == w)
+            return &tips[i];
+    return 0;
+}
+
+static void copy(char *to, size_t size, const char *s)
+{
+    strncpy(to, s ? s : "", size - 1);
+    to[size - 1] = 0;
+}
+
+static unsigned long pixel(unsigned int colorref)
+{
+    XColor c = { .red = (colorref & 0xff) * 257, .green = (colorref >> 8 & 0xff) * 257,
+                 .blue = (colorref >> 16 & 0xff) * 257 };
+    XAllocColor(dpy, DefaultColormap(dpy, DefaultScreen(dpy)), &c);
+    return c.pixel;
+}
+
+/* Shows the tip, sized to its lines, with its top-left corner at the tracked point, or hides it. */
+static void draw(struct tip *t)
+{
+    if (!t->shown) {
+        XUnmapWindow(dpy, t->w);
+        return;
+    }
+    if (!font && !(font = XLoadQueryFont(dpy, "fixed")))
+        return;
+    int pad = 4, line = font->ascent + font->descent, y = pad + font->ascent;
+    int wtitle = XTextWidth(font, t->title, strlen(t->title));
+    int wtext = XTextWidth(font, t->text, strlen(t->text));
+    XMoveResizeWindow(dpy, t->w, t->x, t->y, (wtitle > wtext ? wtitle : wtext) + 2 * pad,
+                      (t->title[0] ? 2 : 1) * line + 2 * pad);
+    XSetWindowBackground(dpy, t->w, pixel(t->bk));
+    XMapRaised(dpy, t->w);
+    XClearWindow(dpy, t->w);
+    GC gc = XCreateGC(dpy, t->w, 0, 0);
+    XSetFont(dpy, gc, font->fid);
+    XSetForeground(dpy, gc, pixel(t->text_color));
+    if (t->title[0]) {
+        XDrawString(dpy, t->w, gc, pad, y, t->title, strlen(t->title));
+        y += line;
+    }
+    XDrawString(dpy, t->w, gc, pad, y, t->text, strlen(t->text));
+    XFreeGC(dpy, gc);
+}
+
+static int q_create(Window unused, void *out)
+{
+    struct tip *t = tip_of(0);
+    XSetWindowAttributes a = { .override_redirect = True };
+    if (!t)
+        return 0;
+    memset(t, 0, sizeof *t);
+    t->bk = 0xe1ffff; /* the light yellow of Windows tips */
+    t->w = XCreateWindow(dpy, DefaultRootWindow(dpy), 0, 0, 1, 1, 1, CopyFromParent, InputOutput,
+                         CopyFromParent, CWOverrideRedirect, &a);
+    *(Window *)out = t->w;
+    return 1;
+}
+
+static int q_destroy(Window w, void *out)
+{
+    struct tip *t = w ? tip_of(w) : 0;
+    if (!t)
+        return 0;
+    XDestroyWindow(dpy, w);
+    t->w = 0;
+    return 1;
+}
+
+struct message { unsigned int msg, wParam; intptr_t lParam; };
+
+static int q_message(Window w, void *out)
+{
+    struct message *m = out;
+    struct tip *t = w ? tip_of(w) : 0;
+    if (!t)
+        return 0;
+    switch (m->msg) {
+    case TTM_ADDTOOLA: case TTM_ADDTOOL: case TTM_UPDATETIPTEXTA: case TTM_UPDATETIPTEXT:
+        copy(t->text, sizeof t->text, ((const TOOLINFO *)m->lParam)->lpszText);
+        break;
+    case TTM_SETTITLEA: copy(t->title, sizeof t->title, (const char *)m->lParam); break;
+    case TTM_SETTIPBKCOLOR: t->bk = m->wParam; break;
+    case TTM_SETTIPTEXTCOLOR: t->text_color = m->wParam; break;
+    /* The point is packed as y in the high word and x in the low word. */
+    case TTM_TRACKPOSITION:
+        t->x = (short)(m->lParam & 0xffff);
+        t->y = (short)(m->lParam >> 16 & 0xffff);
+        break;
+    case TTM_ACTIVATE: case TTM_TRACKACTIVATE: t->shown = m->wParam != 0; break;
+    default: return 0;
+    }
+    draw(t);
+    return 1;
+}
 
 HWND CreateWindowExA(unsigned int dwExStyle, const char *lpClassName, const char *lpWindowName,
                      unsigned int dwStyle, int X, int Y, int nWidth, int nHeight, HWND hWndParent,
                      void *hMenu, void *hInstance, void *lpParam)
 {
-    return __atomic_add_fetch(&next_window, 1, __ATOMIC_RELAXED);
+    Window w = 0;
+    return with_x(0, q_create, &w) ? w : 0;
 }
 
-intptr_t SendMessageA(HWND hWnd, unsigned int Msg, uintptr_t wParam, intptr_t lParam) { return 0; }
-BOOL DestroyWindow(HWND hWnd) { return 1; }
+/* Arguments that 014 declares as Integer carry only their low 32 bits. */
+intptr_t SendMessageA(HWND hWnd, unsigned int Msg, uintptr_t wParam, intptr_t lParam)
+{
+    struct message m = { Msg, (unsigned int)wParam, lParam };
+    return with_x(hWnd, q_message, &m);
+}
+
+BOOL DestroyWindow(HWND hWnd) { return with_x(hWnd, q_destroy, 0); }
 BOOL SetWindowPos(HWND hWnd, HWND hWndInsertAfter, int X, int Y, int cx, int cy, unsigned int uFlags) { return 1; }
 
 /* Device notifications: registration is accepted and gives a handle of its own; no device
  * events are sent here. */
+static uintptr_t next_window = 0x10000;
+
 void *RegisterDeviceNotification(void *hRecipient, void *NotificationFilter, unsigned int Flags)
 {
     return (void *)__atomic_add_fetch(&next_window, 1, __ATOMIC_RELAXED);
