@@ -127,7 +127,7 @@ BOOL GetWindowPlacement(HWND hWnd, WINDOWPLACEMENT *lpwndpl) { return with_x(hWn
 BOOL ClientToScreen(HWND hWnd, POINT *lpPoint) { return with_x(hWnd, q_to_screen, lpPoint); }
 
 /* Tooltip windows: the handle is the id of an override-redirect X11 window; each has a slot here
- * with what the messages gave it. Only the messages that 014 ManualToolTip sends do anything. */
+ * with what the messages gave it. Only text, title, colours, position and showing are served. */
 #define WM_USER 0x400
 enum { TTM_ACTIVATE = WM_USER + 1, TTM_ADDTOOLA = WM_USER + 4, TTM_UPDATETIPTEXTA = WM_USER + 12,
        TTM_TRACKACTIVATE = WM_USER + 17, TTM_TRACKPOSITION = WM_USER + 18,
