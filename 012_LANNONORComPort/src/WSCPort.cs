@@ -5,7 +5,8 @@ namespace LANNONOR.ComPort
 {
     /// <summary>
     /// A port of the WSC32 library. PortName is "COMn"; the library numbers its ports from 0, so
-    /// COMn is hardware port n-1. Settings made while closed are applied by Open.
+    /// COMn is hardware port n-1; Linux's "/dev/ttySn" (COMn+1) is hardware port n. Settings made
+    /// while closed are applied by Open.
     /// </summary>
     public class WSCPort : IPort
     {
@@ -15,7 +16,7 @@ namespace LANNONOR.ComPort
         private bool _rtsEnable;
 
         public string PortName { get; set; }
-        public int HardwarePortNumber { get { return int.Parse(PortName.Substring(3)) - 1; } }
+        public int HardwarePortNumber { get { return PortName.StartsWith("/dev/ttyS") ? int.Parse(PortName.Substring(9)) : int.Parse(PortName.Substring(3)) - 1; } }
         public bool IsOpen { get; private set; }
         public int ReadTimeout { get; set; } = 1000;
         public bool OverlappedIO { get; set; }

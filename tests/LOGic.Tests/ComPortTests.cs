@@ -89,6 +89,9 @@ namespace LOGic.Tests
                 rig.Dispose();
                 Assert.False(rig.Library.Port.IsOpen);
                 Assert.False(rig.Ports.ContainsKey("COM21"));
+                Pool linux = Setup("/dev/ttyS20", 9600, 1, false, false, false);   // Linux's name for COM21
+                Assert.True(linux.OK, linux.ErrorMsg);
+                linux.Dispose();
                 Assert.StartsWith("Error opening COM29:", Setup("COM29", 9600, 1, false, false, false).ErrorMsg);
             }
         }
