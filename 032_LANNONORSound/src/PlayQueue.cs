@@ -756,14 +756,17 @@ namespace LANNONOR.Sound
                     // This sleep is the Spacing gap between clips.
                     Thread.Sleep(_spacing);
                     // Checked again because Dump can dispose and null the buffers during the
-                    // sleep.
-                    if (this.secondaryB == next)
+                    // sleep; under Dump's lock, so it can't run between the check and the hand-over.
+                    lock (SoundQueue)
                     {
-                        next.Play(0, PlayFlags.None);
-                        if (OnFileStart != null) // notify the outside world
-                            OnFileStart();
-                        CreateWaitForEndThreadB();
-                        return;
+                        if (this.secondaryB == next)
+                        {
+                            next.Play(0, PlayFlags.None);
+                            if (OnFileStart != null) // notify the outside world
+                                OnFileStart();
+                            CreateWaitForEndThreadB();
+                            return;
+                        }
                     }
                 }
             }
@@ -823,20 +826,23 @@ namespace LANNONOR.Sound
                         curSecondary = next;
                     }
                     Thread.Sleep(_spacing);
-                    if (this.secondaryA == next)
+                    lock (SoundQueue)
                     {
-                        // A may have been loaded before Volume, Pan or Mute was set.
-                        next.Volume = _volume;
-                        next.Pan = _pan;
-                        next.Play(0, PlayFlags.None);
-                        // A may have been loaded before Mute was set, so its volume is forced to
-                        // silent.
-                        if (_Mute)
-                            next.Volume = -10000;
-                        if (OnFileStart != null) // notify the outside world
-                            OnFileStart();
-                        CreateWaitForEndThreadA();
-                        return;
+                        if (this.secondaryA == next)
+                        {
+                            // A may have been loaded before Volume, Pan or Mute was set.
+                            next.Volume = _volume;
+                            next.Pan = _pan;
+                            next.Play(0, PlayFlags.None);
+                            // A may have been loaded before Mute was set, so its volume is forced to
+                            // silent.
+                            if (_Mute)
+                                next.Volume = -10000;
+                            if (OnFileStart != null) // notify the outside world
+                                OnFileStart();
+                            CreateWaitForEndThreadA();
+                            return;
+                        }
                     }
                 }
             }
