@@ -722,7 +722,9 @@ namespace LANNONOR.Sound
             // it plays the buffer again.
             // The buffer started with is held here, as Dump nulls the field on its own thread.
             SecondarySoundBuffer playing = secondaryA;
-            while ((playing != null && playing.Status == BufferStatus.Playing) || (_paused && EndThreadA == Thread.CurrentThread) || (playing != null && playing.Status == BufferStatus.Playing))
+            if (playing == null)
+                return; // Dump ran before this thread began: it already ended the queue
+            while (playing.Status == BufferStatus.Playing || (_paused && EndThreadA == Thread.CurrentThread) || playing.Status == BufferStatus.Playing)
             { }
             if (EndThreadA != Thread.CurrentThread)
                 return; // Dump let go of this thread: it already ended the queue
@@ -805,7 +807,9 @@ namespace LANNONOR.Sound
             // Same hand-over as onCompletedA, with the roles of A and B swapped.
             // The buffer started with is held here, as Dump nulls the field on its own thread.
             SecondarySoundBuffer playing = secondaryB;
-            while ((playing != null && playing.Status == BufferStatus.Playing) || (_paused && EndThreadB == Thread.CurrentThread) || (playing != null && playing.Status == BufferStatus.Playing))
+            if (playing == null)
+                return; // Dump ran before this thread began: it already ended the queue
+            while (playing.Status == BufferStatus.Playing || (_paused && EndThreadB == Thread.CurrentThread) || playing.Status == BufferStatus.Playing)
             { }
             if (EndThreadB != Thread.CurrentThread)
                 return; // Dump let go of this thread: it already ended the queue
