@@ -574,11 +574,13 @@ namespace LANNONOR.Sound
 
             ToPlay toPlay = new ToPlay();
             toPlay.FileName = Filename;
+            // afterAdd runs under the queue's lock, as in AddMemory: it takes the locks in the
+            // order loadNext and the end threads do (SoundQueue, then bufferCountLock).
             lock (SoundQueue)
             {
                 SoundQueue.Enqueue(toPlay);
+                afterAdd();
             }
-            afterAdd();
             return true;
         }
         public void AddMemory(byte[] wav)
