@@ -242,7 +242,7 @@ namespace LANNONOR.UtilFunctions.HamFunctions.ADIF
 
 				case "L":
 					// True only when the first non-blank character is Y or y.
-					lfvalue = (lfchars.Trim().Substring(0, 1).ToUpper() == "Y");
+					lfvalue = lfchars.Trim().ToUpper().StartsWith("Y", StringComparison.Ordinal);
 					break;
 
 				// Unsupported type found, skip it but will return

@@ -32,7 +32,7 @@ namespace LOGic.Tests
         }
 
         [Fact]
-        public void OpenFailureAndMissingDxccField()
+        public void OpenFailureEmptyFieldsAndMissingDxcc()
         {
             var f = new ADIFFile();
             Assert.False(f.Open(Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".adi")));
@@ -42,6 +42,10 @@ namespace LOGic.Tests
             r.ImportRecord("<CALL:4>K1AB <NAME:0> <RST:x>59");
             Assert.Equal(1, r.Count);
             Assert.Equal("0", r.Field("DXCC").StringRepresentation);
+
+            r.ImportRecord("<CALL:4>K1AB <QSL_RCVD:0:L> <FORCE_INIT:1:L>  <EOR>");
+            Assert.Equal(2, r.Count);
+            Assert.Equal(false, r.Field("FORCE_INIT").Value);
         }
     }
 }
