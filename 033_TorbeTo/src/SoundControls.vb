@@ -416,8 +416,8 @@ Partial Public Class SoundControls
             For Each deviceInfo As PlayQueue.PlayDeviceInfo In _LANNONORSoundObj.PlayDevices
                 comboboxDevice.Items.Add(deviceInfo.Description)
                 ' If no device matches the saved GUID, index 0 is kept and the first device is
-                ' chosen. If several match, the last one wins.
-                If (myGuid = New Guid(deviceInfo.DriverGUID)) Then SoundIndex = index
+                ' chosen. If several match, the last one wins. The no-sound placeholder has no GUID.
+                If deviceInfo.DriverGUID IsNot Nothing AndAlso (myGuid = New Guid(deviceInfo.DriverGUID)) Then SoundIndex = index
                 index += 1
             Next
             ' Setting SelectedIndex raises SelectedIndexChanged, which opens the selected device
@@ -563,8 +563,8 @@ Partial Public Class SoundControls
             If Not _LANNONORSoundObj Is Nothing Then
                 ' This must read the GUID before LoadPlayDevices replaces the list, because
                 ' SelectedIndex points into the old list. The same device is reselected if it is
-                ' still present.
-                myGuid = New Guid(_LANNONORSoundObj.PlayDevices(comboboxDevice.SelectedIndex).DriverGUID.ToString)
+                ' still present. The no-sound placeholder has no GUID and counts as the default device.
+                myGuid = New Guid(If(_LANNONORSoundObj.PlayDevices(comboboxDevice.SelectedIndex).DriverGUID, Guid.Empty).ToString)
                 _LANNONORSoundObj.LoadPlayDevices()
                 setupCombo(myGuid)
             Else

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 Imports System.Windows.Forms
 Imports LANNONOR.Sound
 Imports TorbeTo
@@ -34,6 +35,26 @@ Public Class SoundControlsTests
             Assert.Equal(1, CType(c.Controls("comboboxDevice"), ComboBox).SelectedIndex)
             Assert.Equal(35, q.Volume)
             Assert.Equal(-20, q.Pan)
+            c.ParentForm.Close()
+        End Using
+        File.Delete(ini)
+    End Sub
+
+    <Fact>
+    Public Sub NoSoundDeviceShowsThePlaceholderAndADeviceThatArrivesIsListed()
+        Dim ini As String = Path.GetTempFileName()
+        Using q As New PlayQueue()
+            ' The list LoadPlayDevices makes when no playback device is present.
+            q.PlayDevices.Clear()
+            q.PlayDevices.Add(New PlayQueue.PlayDeviceInfo With {.Description = "(sound not availale)"})
+            Dim c = Host(ini, q)
+            Dim combo = CType(c.Controls("comboboxDevice"), ComboBox)
+            Assert.Equal("(sound not availale)", combo.Text)
+
+            c.NeedToRebuildCombo = True
+            GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(combo, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+            Assert.Equal(2, combo.Items.Count)
+            Assert.Equal("Windows Default Sound Device", combo.Text)
             c.ParentForm.Close()
         End Using
         File.Delete(ini)
