@@ -552,9 +552,10 @@ Partial Public Class SoundControls
 
         ' A zero handle means the registration failed. The control carries on without device
         ' notifications, and r stays zero.
-        If RegisterHidNotification.ToInt32 = IntPtr.Zero.ToInt32 Then
+        If RegisterHidNotification = IntPtr.Zero Then
             MessageBox.Show("SounControls RegisterDeviceNotification Error: " & GetLastError.ToString)
         End If
+        Marshal.FreeHGlobal(pDevBroadcastDeviceInterface)
     End Function
 
     Private Sub comboboxDevice_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles comboboxDevice.MouseDown
