@@ -241,7 +241,7 @@ namespace ComPortControls
                 }
             }
         }
-        [DefaultValue("Com  port error")]
+        [DefaultValue("Com port error")]
         public string ToolTipTitle
         {
             get
