@@ -197,6 +197,7 @@ namespace BradeRia
         {
             this._changed = true;
             this._color = ResetColor.Value;
+            this.panel1.BackColor = this._color;
             // The slider must follow the reset color's alpha, or the next scroll would bring back
             // the old alpha.
             this.trackBar1.Value = (int)ResetColor.Value.A;
