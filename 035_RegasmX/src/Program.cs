@@ -93,12 +93,12 @@ namespace RegasmX
             // showHelp ends the process with exit code 0, so nothing after this runs when help is
             // asked for or no arguments are given.
             if (help || args.Length == 0){showHelp();}
-            string path = Path.GetDirectoryName(pathAndFile);
+            string path = pathAndFile == "" ? "" : Path.GetDirectoryName(pathAndFile);
             if (String.IsNullOrEmpty(path)) {path = Directory.GetCurrentDirectory();}
 
             // Only the file-name part may hold wildcards; the directory part is taken literally,
             // so "bin\*.dll" searches the bin folder under the current directory.
-            string[] files = Directory.GetFiles(path, Path.GetFileName(pathAndFile));
+            string[] files = pathAndFile == "" ? new string[0] : Directory.GetFiles(path, Path.GetFileName(pathAndFile));
 
             if (files.Length == 0)
             {
