@@ -324,6 +324,7 @@ Public Class PriteLix
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim PortStatus As New LANNONOR.ComPort.PortUsersDisplayForm
         PortStatus.ShowDialog()
+        PortStatus.Dispose()
     End Sub
 
     Private Sub PriteLix_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
