@@ -137,13 +137,13 @@ namespace LANNONOR.LOGic.BandMap
           if (_formRef != null && !_formRef.IsDisposed)
           {
             // Close and Dispose run on the form's thread because controls must be destroyed by the
-            // thread that owns them.
+            // thread that owns them; ExitThread there ends that thread's message loop.
             _formRef.Invoke(new MethodInvoker(delegate {
               _formRef.Close();
               _formRef.Dispose();
+              Application.ExitThread();
             }));
           }
-          Application.ExitThread();
         }
   }
 }

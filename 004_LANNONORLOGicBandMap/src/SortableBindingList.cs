@@ -81,6 +81,7 @@ namespace LANNONOR.LOGic.BandMap
             _isSorted = true;
             _sortProperty = prop;
             _sortDirection = direction;
+            OnListChanged(new ListChangedEventArgs(ListChangedType.Reset, -1));
         }
     }
 }

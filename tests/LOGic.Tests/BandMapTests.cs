@@ -1,4 +1,5 @@
 using System;
+using System.ComponentModel;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -58,6 +59,12 @@ namespace LOGic.Tests
                 Assert.Equal(4, bm.spots.Count);
                 bm.resume();
                 Assert.Equal("D@14.001", Rows(bm).Split(' ')[0]);
+
+                // A click on a column header sorts the list in place and tells the grid to redraw it all.
+                ListChangedType changed = ListChangedType.ItemAdded;
+                bm.spots.ListChanged += (o, e) => changed = e.ListChangedType;
+                bm.dgv.Sort(bm.dgv.Columns["colCall"], ListSortDirection.Descending);
+                Assert.Equal(ListChangedType.Reset, changed);
             }
         }
 
@@ -65,6 +72,8 @@ namespace LOGic.Tests
         public void HostAddSpotReachesTheListOnTheFormThread()
         {
             File.Delete("BandMap.config");
+            var hostWindow = new Form();
+            hostWindow.Show();
             var host = new BandMapServer();
             host.RunForm(true);
             host.AddSpot(new spotRec { Call = "A", Freq = 7.01, Band = "40M", ActualMode = "CW" });
@@ -73,6 +82,9 @@ namespace LOGic.Tests
             host.FormRef.Invoke(new Action(() => count = host.FormRef.bandMap1.spots.Count));
             host.Dispose();
             Assert.Equal(2, count);
+            // Dispose ends the band map's thread, not the host's: the host's own window stays.
+            Assert.False(hostWindow.IsDisposed);
+            hostWindow.Dispose();
         }
 
         [Fact]
