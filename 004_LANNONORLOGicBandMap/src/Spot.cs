@@ -118,7 +118,7 @@ namespace LANNONOR.LOGic.BandMap
     public string DaysAgoText
     {
       get { 
-        if (_spotRec.DaysAgo < 0)
+        if (_spotRec.DaysAgo > 0)
           return "Worked on this band and mode " + _spotRec.DaysAgo + " days ago";
         else
           return "";
