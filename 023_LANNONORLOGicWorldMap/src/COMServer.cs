@@ -50,7 +50,7 @@ namespace LANNONOR.LOGic.WorldMap
                 currentBand = value;
 
                 if (_formRef != null && !_formRef.IsDisposed)
-                    _formRef.CurrentBand = value;
+                    _formRef.BeginInvoke(new delNoParms(delegate() { _formRef.CurrentBand = value; }));
 
             }
             get
@@ -204,16 +204,20 @@ namespace LANNONOR.LOGic.WorldMap
         /// <param name="lon">Longitude of desired destination</param>
         public void DrawPath(double lat, double lon)
         {
-            // LatLon is copied out, changed and written back whole, which suggests a value type
-            // whose fields cannot be set in place.
-            LatLon temp; // the form's destination
-            // Runs on the host thread with no null or disposed check, so call it only while the
-            // form exists.
-            temp = _formRef._destination;
-            temp.Lat = lat;
-            temp.Lon = lon;
-            _formRef._destination = temp;
-            this._formRef.picture1.Invalidate();
+            if (_formRef != null && !_formRef.IsDisposed)
+            {
+                _formRef.BeginInvoke(new delNoParms(delegate()
+                {
+                    // LatLon is copied out, changed and written back whole, which suggests a value
+                    // type whose fields cannot be set in place.
+                    LatLon temp; // the form's destination
+                    temp = _formRef._destination;
+                    temp.Lat = lat;
+                    temp.Lon = lon;
+                    _formRef._destination = temp;
+                    this._formRef.picture1.Invalidate();
+                }));
+            }
         }
 
         /// <summary>
@@ -232,13 +236,11 @@ namespace LANNONOR.LOGic.WorldMap
                         _formRef.displayBuffer.Dispose();
                         _formRef.Close();
                         _formRef.Dispose();
+                        // Runs on the form's thread, so it ends that thread's message loop.
+                        Application.ExitThread();
                     }
                 ));
             }
-
-            // Runs on the calling thread, so it ends that thread's message loop, not the form
-            // thread's.
-            Application.ExitThread();
 
 
 

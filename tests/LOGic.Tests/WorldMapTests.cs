@@ -74,14 +74,24 @@ namespace LOGic.Tests
         public void HostCallsReachTheFormThread()
         {
             File.Delete("WorldMap.config");
+            var hostWindow = new Form();
+            hostWindow.Show();
             var host = new COMServer();
+            host.DrawPath(35, 139);
             host.RunForm(true);
             host.Draw(51.5, -0.1);
             host.AddSpot(Spot("A", "20M"));
+            host.DrawPath(35, 139);
             int count = 0;
-            host.FormRef.Invoke(new Action(() => count = host.FormRef.spotQueue.Count));
+            double pathLat = 0;
+            host.FormRef.Invoke(new Action(() => { count = host.FormRef.spotQueue.Count; pathLat = host.FormRef.Destination.Lat; }));
             host.Dispose();
+            host.DrawPath(35, 139);
             Assert.Equal(1, count);
+            Assert.Equal(35, pathLat);
+            // Dispose ends the map's thread, not the host's: the host's own window stays.
+            Assert.False(hostWindow.IsDisposed);
+            hostWindow.Dispose();
             Assert.Equal(51.5, new MapConfig(new MainForm()).LatHere);
         }
 
