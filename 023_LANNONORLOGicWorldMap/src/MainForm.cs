@@ -458,7 +458,7 @@ namespace LANNONOR.LOGic.WorldMap
             else
                 for (int i = 0; i < ll.Length; i++)
                 {
-                    pts[i] = new PointF((float)ll[i].Lat, (float)ll[i].Lon);
+                    pts[i] = new PointF((float)ll[i].Lon, (float)ll[i].Lat);
                 }
             GraphicsPath gp = new GraphicsPath();
             gp.AddClosedCurve(pts);
@@ -478,7 +478,7 @@ namespace LANNONOR.LOGic.WorldMap
             else
                 for (int i = 0; i < ll.Length; i++)
                 {
-                    pts[i] = new PointF((float)ll[i].Lat, (float)ll[i].Lon);
+                    pts[i] = new PointF((float)ll[i].Lon, (float)ll[i].Lat);
                 }
             gp.AddCurve(pts);
             return gp;
@@ -494,7 +494,7 @@ namespace LANNONOR.LOGic.WorldMap
                 pt = new PointF((float)(w.DXMiles * Math.Sin(brg)), (float)(w.DXMiles * Math.Cos(brg)));
             }
             else
-                pt = new PointF((float)ll.Lat, (float)ll.Lon);
+                pt = new PointF((float)ll.Lon, (float)ll.Lat);
             return pt;
         }
 

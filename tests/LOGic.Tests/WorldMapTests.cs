@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -93,6 +94,31 @@ namespace LOGic.Tests
             Assert.False(hostWindow.IsDisposed);
             hostWindow.Dispose();
             Assert.Equal(51.5, new MapConfig(new MainForm()).LatHere);
+        }
+
+        [Fact]
+        public void CylindricalMapPutsThePolesAtLatitude90()
+        {
+            File.WriteAllText("WorldMap.config", "[MapConfig]\nProjection=C\n");
+            string cache = Path.Combine("tmp", "MapCache.png");
+            File.Delete(cache);
+            var f = new MainForm();
+            try
+            {
+                f.Show();
+                using (var map = new Bitmap(cache))
+                {
+                    // 800 map units over 1280 px, origin 400,400: the north pole (lon 0, lat 90) is at 640,784.
+                    Assert.Equal(Color.Red.ToArgb(), map.GetPixel(640, 784).ToArgb());
+                    Assert.Equal(Color.Red.ToArgb(), map.GetPixel(640, 496).ToArgb());
+                }
+            }
+            finally
+            {
+                f.Dispose();
+                File.Delete(cache);
+                File.Delete("WorldMap.config");
+            }
         }
 
         [Fact]
