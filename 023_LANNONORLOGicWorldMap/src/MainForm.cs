@@ -533,6 +533,7 @@ namespace LANNONOR.LOGic.WorldMap
                 suntimer.Enabled = true;
 
             // Starts from the sun-free copy so each tick redraws the shading from scratch.
+            displayBuffer.Dispose();
             displayBuffer = (Bitmap)backgroundBuffer.Clone();
             Graphics gg = Graphics.FromImage(displayBuffer);
 
@@ -548,7 +549,9 @@ namespace LANNONOR.LOGic.WorldMap
             System.IO.Stream myBitmapStream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(
                     "LANNONOR.LOGic.WorldMap.Images.sun.png");
             LatLon pt = sun.SunLatLon;
-            gg.DrawImage(new Bitmap(myBitmapStream), PlotRectangle(pt, 50 * milesPerMapPixel, 50 * milesPerMapPixel));
+            using (Bitmap sunImage = new Bitmap(myBitmapStream))
+                gg.DrawImage(sunImage, PlotRectangle(pt, 50 * milesPerMapPixel, 50 * milesPerMapPixel));
+            myBitmapStream.Dispose();
 
             GraphicsPath grayline = PlotClosedCurve(sun.GrayLine());
             // If the grayline outline contains the sun point the outline bounds the lit side, so

@@ -122,6 +122,18 @@ namespace LOGic.Tests
         }
 
         [Fact]
+        public void SunTickReleasesTheMapItReplaces()
+        {
+            using (MainForm f = Open())
+            {
+                Bitmap shown = f.displayBuffer;
+                f.DrawSun(false);
+                Assert.Same(f.displayBuffer, f.picture1.Image);
+                Assert.Throws<ArgumentException>(() => shown.Width);
+            }
+        }
+
+        [Fact]
         public void MouseShowsDistanceAndBearingFromHomeAndClickTurnsRotor()
         {
             using (MainForm f = Open())
