@@ -634,7 +634,8 @@ namespace LANNONOR.LOGic.WorldMap
 
         private void spnLat_ValueChanged(object sender, EventArgs e)
         {
-            mapfeature_Click(null, null);
+            if (ActiveControl == spnLat)  // Human changed it ... not Load filling the boxes
+                mapfeature_Click(null, null);
         }
     }
 }
