@@ -57,6 +57,13 @@ namespace LANNONOR.LOGic.WorldMap
       _tooltip.ToolTipIcon = ToolTipIcon.Info;
     }
 
+    protected override void Dispose(bool disposing)
+    {
+      if (disposing)
+        _tooltip.Dispose();
+      base.Dispose(disposing);
+    }
+
     protected override void OnPaint(PaintEventArgs e)
     {
       // Transparency is set while painting so only the shape covers the map.
