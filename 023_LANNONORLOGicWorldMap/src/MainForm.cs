@@ -458,7 +458,7 @@ namespace LANNONOR.LOGic.WorldMap
             else
                 for (int i = 0; i < ll.Length; i++)
                 {
-                    pts[i] = new PointF((float)ll[i].Lat, (float)ll[i].Lon);
+                    pts[i] = new PointF((float)ll[i].Lon, (float)ll[i].Lat);
                 }
             GraphicsPath gp = new GraphicsPath();
             gp.AddClosedCurve(pts);
@@ -478,7 +478,7 @@ namespace LANNONOR.LOGic.WorldMap
             else
                 for (int i = 0; i < ll.Length; i++)
                 {
-                    pts[i] = new PointF((float)ll[i].Lat, (float)ll[i].Lon);
+                    pts[i] = new PointF((float)ll[i].Lon, (float)ll[i].Lat);
                 }
             gp.AddCurve(pts);
             return gp;
@@ -494,7 +494,7 @@ namespace LANNONOR.LOGic.WorldMap
                 pt = new PointF((float)(w.DXMiles * Math.Sin(brg)), (float)(w.DXMiles * Math.Cos(brg)));
             }
             else
-                pt = new PointF((float)ll.Lat, (float)ll.Lon);
+                pt = new PointF((float)ll.Lon, (float)ll.Lat);
             return pt;
         }
 
@@ -533,6 +533,7 @@ namespace LANNONOR.LOGic.WorldMap
                 suntimer.Enabled = true;
 
             // Starts from the sun-free copy so each tick redraws the shading from scratch.
+            displayBuffer.Dispose();
             displayBuffer = (Bitmap)backgroundBuffer.Clone();
             Graphics gg = Graphics.FromImage(displayBuffer);
 
@@ -548,7 +549,9 @@ namespace LANNONOR.LOGic.WorldMap
             System.IO.Stream myBitmapStream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(
                     "LANNONOR.LOGic.WorldMap.Images.sun.png");
             LatLon pt = sun.SunLatLon;
-            gg.DrawImage(new Bitmap(myBitmapStream), PlotRectangle(pt, 50 * milesPerMapPixel, 50 * milesPerMapPixel));
+            using (Bitmap sunImage = new Bitmap(myBitmapStream))
+                gg.DrawImage(sunImage, PlotRectangle(pt, 50 * milesPerMapPixel, 50 * milesPerMapPixel));
+            myBitmapStream.Dispose();
 
             GraphicsPath grayline = PlotClosedCurve(sun.GrayLine());
             // If the grayline outline contains the sun point the outline bounds the lit side, so

@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -74,15 +75,62 @@ namespace LOGic.Tests
         public void HostCallsReachTheFormThread()
         {
             File.Delete("WorldMap.config");
+            var hostWindow = new Form();
+            hostWindow.Show();
             var host = new COMServer();
+            host.DrawPath(35, 139);
             host.RunForm(true);
             host.Draw(51.5, -0.1);
             host.AddSpot(Spot("A", "20M"));
+            host.DrawPath(35, 139);
             int count = 0;
-            host.FormRef.Invoke(new Action(() => count = host.FormRef.spotQueue.Count));
+            double pathLat = 0;
+            host.FormRef.Invoke(new Action(() => { count = host.FormRef.spotQueue.Count; pathLat = host.FormRef.Destination.Lat; }));
             host.Dispose();
+            host.DrawPath(35, 139);
             Assert.Equal(1, count);
+            Assert.Equal(35, pathLat);
+            // Dispose ends the map's thread, not the host's: the host's own window stays.
+            Assert.False(hostWindow.IsDisposed);
+            hostWindow.Dispose();
             Assert.Equal(51.5, new MapConfig(new MainForm()).LatHere);
+        }
+
+        [Fact]
+        public void CylindricalMapPutsThePolesAtLatitude90()
+        {
+            File.WriteAllText("WorldMap.config", "[MapConfig]\nProjection=C\n");
+            string cache = Path.Combine("tmp", "MapCache.png");
+            File.Delete(cache);
+            var f = new MainForm();
+            try
+            {
+                f.Show();
+                using (var map = new Bitmap(cache))
+                {
+                    // 800 map units over 1280 px, origin 400,400: the north pole (lon 0, lat 90) is at 640,784.
+                    Assert.Equal(Color.Red.ToArgb(), map.GetPixel(640, 784).ToArgb());
+                    Assert.Equal(Color.Red.ToArgb(), map.GetPixel(640, 496).ToArgb());
+                }
+            }
+            finally
+            {
+                f.Dispose();
+                File.Delete(cache);
+                File.Delete("WorldMap.config");
+            }
+        }
+
+        [Fact]
+        public void SunTickReleasesTheMapItReplaces()
+        {
+            using (MainForm f = Open())
+            {
+                Bitmap shown = f.displayBuffer;
+                f.DrawSun(false);
+                Assert.Same(f.displayBuffer, f.picture1.Image);
+                Assert.Throws<ArgumentException>(() => shown.Width);
+            }
         }
 
         [Fact]
