@@ -76,11 +76,15 @@ namespace LANNONOR.LOGic.Sound {
             // An empty port name or SerialLines.none leaves PTT unconfigured: no port, no relays,
             // and setting PTT only records the value.
             if (! string.IsNullOrEmpty(pttPortName) && pttLine != SerialLines.none) {
-                pttPooledPort = new LANNONOR.ComPort.Pool();
-                pttPooledPort.Setup(pttPortName, 0, 0, "Voice PTT (" + pttLine.ToString() + ")",
+                // The pool is kept only once its Setup succeeds, so a port that fails to open leaves
+                // PTT unconfigured and the reason is thrown.
+                Pool pool = new LANNONOR.ComPort.Pool();
+                if (!pool.Setup(pttPortName, 0, 0, "Voice PTT (" + pttLine.ToString() + ")",
                     pttLine == SerialLines.DTR,
                     pttLine == SerialLines.RTS,
-                    false);
+                    false))
+                    throw new Exception(pool.ErrorMsg);
+                pttPooledPort = pool;
 
                 pttComPort = pttPooledPort.Library.Port;
 

@@ -46,5 +46,16 @@ namespace LOGic.Tests
             }
             File.Delete(wav);
         }
+
+        [Fact]
+        public void APortThatFailsToOpenLeavesPttUnset()
+        {
+            System.Environment.SetEnvironmentVariable("WSC_COM62", "/nonexistent/com62");
+            var q = new LANNONOR.LOGic.Sound.PlayQueue();
+            Assert.StartsWith("Error opening COM62", Assert.ThrowsAny<System.Exception>(() => q.Setup("COM62", SerialLines.DTR)).Message);
+            Assert.Equal("", q.pttPort);
+            q.PTT = true;
+            q.Dispose();
+        }
     }
 }
