@@ -83,11 +83,11 @@ namespace LANNONOR.AsyncSocketClient
             // Any previous connection is closed first, so a repeated Connect never leaves two
             // sockets open; this may raise a disconnect event before the connect event.
             Disconnect();
-            socket = new Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp);
+            socket = new Socket(AddressFamily.InterNetworkV6, SocketType.Stream, ProtocolType.Tcp);
             try
             {
-                // The socket is IPv4, so setting an IPv6 option can throw; the empty catch lets
-                // Connect carry on either way.
+                // The socket is IPv6 and this lets it reach IPv4 hosts too, so a host of either
+                // family connects; the empty catch lets Connect carry on where the option is refused.
                 socket.SetSocketOption(SocketOptionLevel.IPv6, SocketOptionName.IPv6Only, false);
             }
             catch
@@ -179,8 +179,8 @@ namespace LANNONOR.AsyncSocketClient
                 _connected = true;
                 SetupRecieveCallback(socket);
             }
-            // Subscribed on every successful Connect call and removed once in Dispose, so repeated
-            // connects add repeated handlers.
+            // Removed before it is added, so repeated connects hold one handler, which Dispose removes.
+            SystemEvents.PowerModeChanged -= OnPowerModeChange;
             SystemEvents.PowerModeChanged += OnPowerModeChange;
             if (OnConnectOrDisconnect != null)
             {
@@ -222,6 +222,8 @@ namespace LANNONOR.AsyncSocketClient
             }
             if (handler.Connected)
             {
+                // Blocking again once connected, so Send sends all of its data.
+                handler.Blocking = true;
                 SetupRecieveCallback(handler);
                 _connected = true;
             }
@@ -237,7 +239,9 @@ namespace LANNONOR.AsyncSocketClient
             // pending connect is not closed here.
             if (socket != null && _connected)
             {
-                socket.Shutdown(SocketShutdown.Both);
+                // A connection the peer reset is no longer connected and can't be shut down.
+                if (socket.Connected)
+                    socket.Shutdown(SocketShutdown.Both);
                 socket.Close();
                 _connected = false;
                 socket = null;
@@ -277,6 +281,10 @@ namespace LANNONOR.AsyncSocketClient
                 catch (ObjectDisposedException)
                 {
                     return;
+                }
+                catch (SocketException ex) when (ex.SocketErrorCode == SocketError.ConnectionReset)
+                {
+                    len = 0;   // the peer reset the connection: it ends as a close does
                 }
                 if (len > 0)
                 {

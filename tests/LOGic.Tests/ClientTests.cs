@@ -49,6 +49,31 @@ namespace LOGic.Tests
         }
 
         [Fact]
+        public void RemoteResetDisconnectsWithAnError()
+        {
+            var server = new TcpListener(IPAddress.Loopback, 0);
+            server.Start();
+            int port = ((IPEndPoint)server.LocalEndpoint).Port;
+            Task.Run(() =>
+            {
+                var peer = server.AcceptSocket();
+                Thread.Sleep(300);
+                peer.LingerState = new LingerOption(true, 0);
+                peer.Close();   // a reset, not a close
+            });
+            var events = new BlockingCollection<string>();
+            using (var client = new Client())
+            {
+                client.OnErrorDisconnect += () => events.Add("error disconnect");
+                Assert.True(client.Connect("127.0.0.1:" + port));
+                string e;
+                Assert.True(events.TryTake(out e, 5000));
+                Assert.False(client.Connected);
+            }
+            server.Stop();
+        }
+
+        [Fact]
         public void ClosedPortGivesFalseAndMessage()
         {
             var probe = new TcpListener(IPAddress.Loopback, 0);
@@ -58,6 +83,8 @@ namespace LOGic.Tests
             using (var client = new Client())
             {
                 Assert.False(client.Connect("127.0.0.1:" + port));
+                Assert.Equal("Host did not respond", client.ConnectErrorMessage);
+                Assert.False(client.Connect("::1"));   // an IPv6 host, on port 23
                 Assert.Equal("Host did not respond", client.ConnectErrorMessage);
             }
         }
