@@ -84,7 +84,7 @@ namespace LANNONOR.MultiMonitorManager
 		public IMainWindowProcess GetWindowInfo(int hwnd)
 		{
 			// Returns null when no main window has this handle, and throws when several do. The
-			// callers below dereference the result without checking it.
+			// callers below then leave the windows where they are.
 			return MainWindowProcessHelper.GetMainWindowProcesses().SingleOrDefault(x => x.MainWindowHandle == (IntPtr)hwnd);
 		}
 
@@ -95,6 +95,8 @@ namespace LANNONOR.MultiMonitorManager
 			// window2 is the window to center into
 			MultiManagerMonitor w = new MultiManagerMonitor();
 			IMainWindowProcess w1 = w.GetWindowInfo(Window1Hwnd);
+			if (w1 == null)
+				return;
 			// Uses the monitor of the first window and moves the second window onto it. First
 			// throws when that window's monitor is no longer listed.
 			MONITORINFO hMonitor = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
@@ -104,6 +106,8 @@ namespace LANNONOR.MultiMonitorManager
 		{
 			MultiManagerMonitor mm = new MultiManagerMonitor();
 			IMainWindowProcess w1 = mm.GetWindowInfo(Window1Hwnd);
+			if (w1 == null)
+				return;
 			MONITORINFO hMonitor = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
 			WindowHelper.SetWindowPos(new IntPtr(Window2hwnd), WindowZOrder.HWND_TOP, hMonitor.work.left + Offset, hMonitor.work.top + Offset, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
 		}
@@ -112,6 +116,8 @@ namespace LANNONOR.MultiMonitorManager
 			MultiManagerMonitor mm = new MultiManagerMonitor();
 			IMainWindowProcess w1 = mm.GetWindowInfo(Window1Hwnd);
 			IMainWindowProcess w2 = mm.GetWindowInfo(Window2Hwnd);
+			if (w1 == null || w2 == null)
+				return;
 			MONITORINFO hMonitor = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
 			// The offset keeps the window's bottom-right corner that many pixels in from the work
 			// area's bottom-right corner. The window's size is unchanged.
@@ -121,6 +127,8 @@ namespace LANNONOR.MultiMonitorManager
 		{
 			MultiManagerMonitor mm = new MultiManagerMonitor();
 			IMainWindowProcess w1 = mm.GetWindowInfo(Window1Hwnd);
+			if (w1 == null)
+				return;
 			MONITORINFO hMonitor = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
 			// Left and Top are measured from the work-area corner, not from the virtual screen.
 			WindowHelper.SetWindowPos(new IntPtr(Window2hwnd), WindowZOrder.HWND_TOP, hMonitor.work.left + Left, hMonitor.work.top + Top, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
@@ -131,7 +139,7 @@ namespace LANNONOR.MultiMonitorManager
 		public bool InsureWindowTitleBarIsVisible(int wh)
 		{
 			IMainWindowProcess w1 = GetWindowInfo(wh);
-			if (!w1.IsWindowRectValid)
+			if (w1 == null || !w1.IsWindowRectValid)
 			{
 				return false;
 			}

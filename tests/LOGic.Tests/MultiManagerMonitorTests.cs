@@ -53,5 +53,23 @@ namespace LOGic.Tests
                 Assert.Equal(new Point(work.Right - 75, work.Bottom - 25), f.Location);
             }
         }
+
+        [Fact]
+        public void AHandleThatIsNoMainWindowLeavesTheWindowsAlone()
+        {
+            using (var f = Open(100, 100, 300, 200))
+            {
+                var b = new Button();
+                f.Controls.Add(b);
+                int hf = f.Handle.ToInt32(), hb = b.Handle.ToInt32();
+                var m = new MultiManagerMonitor();
+                m.CenterWindowInMonitor(hb, hf);
+                m.TopLeftWindowInMonitor(hb, hf);
+                m.BottomRightWindowInMonitor(hf, hb);
+                m.XYWindowInMonitor(hb, hf, 10, 10);
+                Assert.False(m.InsureWindowTitleBarIsVisible(hb));
+                Assert.Equal(new Point(100, 100), f.Location);
+            }
+        }
     }
 }
