@@ -89,7 +89,7 @@ namespace LANNONOR.Sound
         /// Before a playback device's secondary buffers can be played, a primary 
         /// buffer must be described and associated with the device. 
         /// </summary>
-        public void SetPrimaryBuffer(short channels, short frequency, short bitRate)
+        public void SetPrimaryBuffer(short channels, int frequency, short bitRate)
         {
             // This requires an open device. If Open has not succeeded, device is null here.
             SoundBufferDescription buffd = new SoundBufferDescription();
