@@ -4,6 +4,7 @@ using System.Collections.Generic;
 using LANNONOR.UtilFunctions.HamFunctions;
 using System.Linq;
 using System.ComponentModel;
+using System.Text.RegularExpressions;
 
 namespace LANNONOR.POTAApp
 {
@@ -71,9 +72,8 @@ namespace LANNONOR.POTAApp
 
         static QSL()
         {
-            // Ordering changes which overlapping phrases are removed first; a phrase shorter than
-            // two characters would throw here.
-            NotQSL = NotQSL.SortBy(x => x.Substring(1, 1), ListSortDirection.Descending).ToList();   //sort by the second letter, descending
+            // Longer phrases are removed first, so "VIA AURORA" goes whole before "AURORA" can break it.
+            NotQSL = NotQSL.SortBy(x => x.Length, ListSortDirection.Descending).ToList();   //give longer items precedence
             // Longer triggers go first so that "QSL VIA" becomes one marker instead of "QSL"
             // leaving "VIA" behind.
             IsQSL = IsQSL.SortBy(x => x.Length, ListSortDirection.Descending).ToList();   //give longer items precedence - only important if one item contains another
@@ -88,8 +88,8 @@ namespace LANNONOR.POTAApp
             Info = Info.Replace("BURU", "BUREAU");
             Info = Info.Replace("BURO", "BUREAU");
             Info = Info.Replace(" HOME CALL", "HOMECALL");
-            // Matches any word starting with HC, e.g. " HCX" becomes "HOMECALLX".
-            Info = Info.Replace(" HC", "HOMECALL");
+            // Matches HC only as a whole word, so a callsign such as HC1ABC stays.
+            Info = Regex.Replace(Info, @" HC\b", "HOMECALL");
             Info = Info.Replace(" H C", "HOMECALL");
             Info = Info.Replace(" LOTW ONLY", "LOTWONLY");
             Info = Info.Replace(" ONLY LOTW", "LOTWONLY");

@@ -75,6 +75,8 @@ namespace LOGic.Tests
         [InlineData("eqsl", "EQSL")]
         [InlineData("BURO", "BUREAU")]
         [InlineData("HC", "HOME CALL")]
+        [InlineData("qsl via hc1abc", "HC1ABC")]
+        [InlineData("via aurora 599 qsl via w1aw", "W1AW")]
         [InlineData("QSL VIA JO59AB", null)]
         [InlineData("tnx qso", null)]
         public void QSLRouteFromSpotComment(string comment, string route)
