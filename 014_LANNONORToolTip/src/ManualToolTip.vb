@@ -56,7 +56,7 @@ Public Class ManualToolTip
     Private Const TTF_CENTERTIP As Short = &H2S
     Private Const TTM_ADDTOOLA As Integer = (WM_USER + 4)
     Private Const TTM_ACTIVATE As Integer = (WM_USER + 1)
-    Private Const TTM_UPDATETIPTEXT As Integer = (WM_USER + 57)
+    Private Const TTM_UPDATETIPTEXT As Integer = (WM_USER + 12)
     Private Const TTM_UPDATETIPTEXTA As Integer = (WM_USER + 12)
     Private Const TTM_SETMAXTIPWIDTH As Integer = (WM_USER + 24)
     Private Const TTM_SETTIPBKCOLOR As Integer = (WM_USER + 19)
@@ -73,10 +73,10 @@ Public Class ManualToolTip
     Private Const TTM_TRACKACTIVATE As Integer = (WM_USER + 17)
     Private Const TTM_TRACKPOSITION As Integer = (WM_USER + 18)
     Private Const WS_POPUP As Integer = &H80000000
-    Private Const TTM_ADDTOOL As Integer = (WM_USER + 50)
-    Private Const TTM_DELTOOL As Integer = (WM_USER + 51)
-    Private Const TTM_GETTOOLINFO As Integer = (WM_USER + 53)
-    Private Const TTM_SETTOOLINFO As Integer = (WM_USER + 54)
+    Private Const TTM_ADDTOOL As Integer = (WM_USER + 4)
+    Private Const TTM_DELTOOL As Integer = (WM_USER + 5)
+    Private Const TTM_GETTOOLINFO As Integer = (WM_USER + 8)
+    Private Const TTM_SETTOOLINFO As Integer = (WM_USER + 9)
 
     Private Const TOOLTIPS_CLASSA As String = "tooltips_class32"
 
@@ -375,7 +375,7 @@ Public Property MaxWidth() As Integer
         AddHandler Control.MouseDown, AddressOf parent_mousedown
 
         ' Close handlers are attached only for Form or UserControl parents. Any other parent
-        ' throws after the tip is already showing.
+        ' closes the tip again and throws.
         If TypeOf (controlParent) Is Form Then
             AddHandler DirectCast(controlParent, Form).MouseDown, New System.Windows.Forms.MouseEventHandler(AddressOf parent_mousedown)
 
@@ -388,6 +388,7 @@ Public Property MaxWidth() As Integer
             AddHandler DirectCast(controlParent, UserControl).Move, AddressOf parent_EventArgs
             AddHandler DirectCast(controlParent, UserControl).MouseMove, AddressOf parent_mousemove
         Else
+            Destroy()
             Throw New Exception("Tooltip: control parent is not form or usercontrol")
         End If
 
@@ -402,7 +403,10 @@ Public Property MaxWidth() As Integer
     Public Sub CreateToolTip(ByVal oControl As Control)
 
         ' Any earlier tip window is destroyed here, together with every tool added to it,
-        ' including those from SetToolTip.
+        ' including those from SetToolTip, which are dropped from the table too.
+        For Each ctrl As Control In tooltexts.Clone().Keys
+            SetToolTip(ctrl, Nothing)
+        Next
         If (m_lTTHwnd <> 0) Then
             Call DestroyWindow(m_lTTHwnd)
         End If
@@ -482,14 +486,14 @@ Public Property MaxWidth() As Integer
         ' Handlers are removed only when Show attached them, that is, while Control is set.
         If Control IsNot Nothing Then
             RemoveHandler Control.MouseDown, AddressOf parent_mousedown
-            ' Show accepts only Form or UserControl parents, so this branch handles UserControl.
+            ' Show attaches these handlers only to a Form or UserControl parent.
             If TypeOf (controlParent) Is Form Then
                 RemoveHandler DirectCast(controlParent, Form).MouseDown, AddressOf parent_mousedown
 
                 RemoveHandler DirectCast(controlParent, Form).FormClosing, AddressOf parent_EventArgs
                 RemoveHandler DirectCast(controlParent, Form).Move, AddressOf parent_EventArgs
                 RemoveHandler DirectCast(controlParent, Form).MouseMove, AddressOf parent_mousemove
-            Else
+            ElseIf TypeOf (controlParent) Is UserControl Then
                 RemoveHandler DirectCast(controlParent, UserControl).MouseDown, AddressOf parent_mousedown
                 RemoveHandler DirectCast(controlParent, UserControl).Move, AddressOf parent_EventArgs
                 RemoveHandler DirectCast(controlParent, UserControl).MouseMove, AddressOf parent_mousemove
@@ -501,6 +505,7 @@ Public Property MaxWidth() As Integer
         '/* destroy tooltip window */
         If (m_lTTHwnd) Then
             Call DestroyWindow(m_lTTHwnd)
+            m_lTTHwnd = 0
         End If
 
     End Sub
@@ -546,7 +551,8 @@ Public Property MaxWidth() As Integer
     Private Sub Control_Resize(ByVal sender As Object, ByVal e As EventArgs)
         ti.hwnd = DirectCast(sender, Control).Handle
         ' The stored tool info for this control is read first, so only the rectangle changes when
-        ' it is written back.
+        ' it is written back. The text buffer is the control's own text, so the copied text fits.
+        ti.text = tooltexts(sender)
         SendMessageBT(m_lTTHwnd, TTM_GETTOOLINFO, 0, ti)
         ti.lpRect = DirectCast(sender, Control).ClientRectangle
         SendMessageBT(m_lTTHwnd, TTM_SETTOOLINFO, 0, ti)

@@ -29,6 +29,8 @@ Public Class ManualToolTipTests
             Dim tip As New ManualToolTip With {.TipText = "tip"}
             tip.CreateToolTip(b)
             Assert.Throws(Of Exception)(Sub() tip.Show(1, 1, b))
+            ' A click on the control afterwards finds no close handler left behind.
+            GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)})
         End Using
     End Sub
 End Class
