@@ -20,9 +20,8 @@ namespace LANNONOR.Zip
         /// <returns>Contents of the file as a string</returns>
         public string UnzipEntryToString(string ZIPLibrary, string FileToExtract)
         {
-            // Update mode needs read and write access to the file, so a read-only file or one held
-            // open elsewhere fails here even though this method only reads.
-            using (var Archive = ZipFile.Open(ZIPLibrary, ZipArchiveMode.Update))
+            // Read mode needs only read access, so a read-only file opens and the file is never rewritten.
+            using (var Archive = ZipFile.Open(ZIPLibrary, ZipArchiveMode.Read))
             {
                 // An archive with zero entries raises this same message, even when the file exists
                 // and is a valid ZIP.
@@ -49,7 +48,7 @@ namespace LANNONOR.Zip
         /// <returns>Contents of the file as a byte array</returns>
         public byte[] UnzipEntryToByteArray(string ZIPLibrary, string FileToExtract)
         {
-            using (var Archive = ZipFile.Open(ZIPLibrary, ZipArchiveMode.Update))
+            using (var Archive = ZipFile.Open(ZIPLibrary, ZipArchiveMode.Read))
             {
                 if (Archive.Entries.Count == 0) throw new Exception(FileToExtract + " does not exist or is not a .ZIP file");
 
@@ -107,7 +106,7 @@ namespace LANNONOR.Zip
         /// <param name="SaveToFileName">The full path to the new file</param>
         public void UnzipEntryToFile(string ZIPLibrary, string FileToExtract, string SaveToFileName)
         {
-            using (var Archive = ZipFile.Open(ZIPLibrary, ZipArchiveMode.Update))
+            using (var Archive = ZipFile.Open(ZIPLibrary, ZipArchiveMode.Read))
             {
                 if (Archive.Entries.Count == 0) throw new Exception(FileToExtract + " does not exist or is not a .ZIP file");
 
@@ -127,7 +126,7 @@ namespace LANNONOR.Zip
         /// <returns>True if entry exists within ZIP file, else false.</returns>
         public bool DoesEntryExist(string ZIPLibrary, string FileToExtract)
         {
-            using (var Archive = ZipFile.Open(ZIPLibrary, ZipArchiveMode.Update))
+            using (var Archive = ZipFile.Open(ZIPLibrary, ZipArchiveMode.Read))
             {
                 // An empty archive throws rather than returning false, so this only avoids an
                 // exception for a missing entry.
@@ -143,7 +142,7 @@ namespace LANNONOR.Zip
         /// <param name="ZIPLibrary">The full path to a ZIP file</param>
         public int EntryCount(string ZIPLibrary)
         {
-            using (var Archive = ZipFile.Open(ZIPLibrary, ZipArchiveMode.Update))
+            using (var Archive = ZipFile.Open(ZIPLibrary, ZipArchiveMode.Read))
             {
                 // Directory entries are counted too, since Entries lists every record in the
                 // archive.

@@ -25,6 +25,8 @@ namespace LOGic.Tests
             Assert.Equal("K1AB;W1XYZ", File.ReadAllText(Path.Combine(dir, "out.dat")));
             Assert.Equal(new[] { 75, 49 }, z.convertByteToInt(new byte[] { 75, 49 }));
             Assert.Contains("not found", Assert.Throws<Exception>(() => z.UnzipEntryToString(zipFile, "none.dat")).Message);
+            using (File.OpenRead(zipFile))
+                Assert.Equal(10, z.UnzipEntryToByteArray(zipFile, "cty.dat").Length);
             Directory.Delete(dir, true);
         }
     }
