@@ -65,6 +65,8 @@ namespace LOGic.Tests
             Assert.False((ModeComparable)"FT8" == "FT4");
             Assert.Equal(new[] { "CW", "CWN", "RTTY", "LSB", "USB" },
                 new ModeComparable[] { "USB", "RTTY", "CWN", "LSB", "CW" }.OrderBy(x => x).Select(x => (string)x));
+            var none = new ModeComparable(null);
+            Assert.Equal(new[] { -1, 1, 0 }, new[] { ((ModeComparable)"CW").CompareTo(none), none.CompareTo("CW"), none.CompareTo(none) });
         }
 
         [Fact]

@@ -94,8 +94,9 @@ namespace LOGicModel.HamObjects
 
         public int CompareTo(ModeComparable other)
         {
+            // A null mode sorts after every other mode, and two nulls are equal.
             if (this == new ModeComparable(null) || other == new ModeComparable(null))
-                return 1;
+                return (this == new ModeComparable(null) ? 1 : 0) - (other == new ModeComparable(null) ? 1 : 0);
             
             // Within a family the full text decides, e.g. CW < CWN < CWNR < CWR. Across families
             // the family name decides.
