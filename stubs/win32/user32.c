@@ -131,11 +131,9 @@ BOOL ClientToScreen(HWND hWnd, POINT *lpPoint) { return with_x(hWnd, q_to_screen
 #define WM_USER 0x400
 enum { TTM_ACTIVATE = WM_USER + 1, TTM_ADDTOOLA = WM_USER + 4, TTM_UPDATETIPTEXTA = WM_USER + 12,
        TTM_TRACKACTIVATE = WM_USER + 17, TTM_TRACKPOSITION = WM_USER + 18,
-       TTM_SETTIPBKCOLOR = WM_USER + 19, TTM_SETTIPTEXTCOLOR = WM_USER + 20, TTM_SETTITLEA = WM_USER + 32,
-       TTM_ADDTOOL = WM_USER + 50, TTM_UPDATETIPTEXT = WM_USER + 57 };
+       TTM_SETTIPBKCOLOR = WM_USER + 19, TTM_SETTIPTEXTCOLOR = WM_USER + 20, TTM_SETTITLEA = WM_USER + 32 };
 
-/* TOOLINFO as 014 declares it: 32-bit handles, the text an ANSI string (014 passes ANSI text with
- * the W message numbers too). */
+/* TOOLINFO as 014 declares it: 32-bit handles, the text an ANSI string. */
 typedef struct {
     unsigned int cbSize, uFlags, hwnd, uId;
     RECT rect;
@@ -236,7 +234,7 @@ static int q_message(Window w, void *out)
     if (!t)
         return 0;
     switch (m->msg) {
-    case TTM_ADDTOOLA: case TTM_ADDTOOL: case TTM_UPDATETIPTEXTA: case TTM_UPDATETIPTEXT:
+    case TTM_ADDTOOLA: case TTM_UPDATETIPTEXTA:
         copy(t->text, sizeof t->text, ((const TOOLINFO *)m->lParam)->lpszText);
         break;
     case TTM_SETTITLEA: copy(t->title, sizeof t->title, (const char *)m->lParam); break;
