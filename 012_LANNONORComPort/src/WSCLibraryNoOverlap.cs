@@ -351,14 +351,15 @@ namespace LANNONOR.ComPort
 			}
 			set
 			{
-				_log = value;
 				// The log file is created on first enable using the current PortName, so PortName
-				// should be set before logging is turned on.
+				// should be set before logging is turned on. If it cannot be created, the exception
+				// leaves Log off.
 				if (value && Logger == null)
 				{
 					Logger = new Logger(_port.PortName);
 					Logger.ShowAsciiOfBinaryInLog = ShowAsciiOfBinaryInLog;
 				}
+				_log = value;
 			}
 		}
 
@@ -810,8 +811,8 @@ namespace LANNONOR.ComPort
 			if (sw == null)
 			{
 				var i = 1;
-				// Tries "<port>_Log_2.txt", "_Log_3.txt" and so on until a file can be opened for
-				// appending. The loop has no upper bound.
+				// Tries "<port>_Log_2.txt", "_Log_3.txt" and so on while each file is in use; a
+				// folder that cannot be written to ends the loop with openFile's exception.
 				while (sw == null)
 				{
 					i++;
@@ -828,9 +829,9 @@ namespace LANNONOR.ComPort
 			{
 				retVal = File.AppendText(fileName);
 			}
-			catch (Exception)
+			catch (IOException)
 			{
-				// Do nothing!
+				// In use by another writer: the caller tries the next name.
 			}
 			return retVal;
 		}
