@@ -355,7 +355,7 @@ namespace LANNONOR.ComPort
 
         private void SendInterruptData(object messageObj)
         {
-            DataReceived((string)messageObj);
+            DataReceived?.Invoke((string)messageObj);
         }
 
         /// <summary>
@@ -389,7 +389,7 @@ namespace LANNONOR.ComPort
 
         private void SendInterruptDataBinary(object messageObj)
         {
-            DataReceivedBinary((byte[])messageObj);
+            DataReceivedBinary?.Invoke((byte[])messageObj);
 
         }
 

@@ -322,17 +322,17 @@ namespace LANNONOR.ComPort
 		}
 
 		/// <summary>
-		/// Runs on a worker thread. DataReceived is read at call time, so it must still have a
-		/// handler when the thread runs.
+		/// Runs on a worker thread. DataReceived is read at call time, so data that arrives after
+		/// the last handler is removed is dropped.
 		/// </summary>
 		public void SendInterruptData(object Data)
 		{
-			DataReceived((string)Data);
+			DataReceived?.Invoke((string)Data);
 		}
 
 		public void SendInterruptDataBinary(object Data)
 		{
-			DataReceivedBinary((byte[])Data);
+			DataReceivedBinary?.Invoke((byte[])Data);
 		}
 
 		public bool TimedOut

@@ -156,7 +156,8 @@ namespace LOGic.Tests
                 ILibrary lib = pool.Library;
                 var got = new List<string>();
                 lib.DataReceived += s => { lock (got) got.Add(s); };
-                lib.DataReceivedBinary += b => { lock (got) got.Add(BitConverter.ToString(b)); };
+                Library.delDataReceivedBinary binary = b => { lock (got) got.Add(BitConverter.ToString(b)); };
+                lib.DataReceivedBinary += binary;
                 try
                 {
                     lib.DataReceivedEventPacketTerminator = "\r\n";
@@ -176,6 +177,11 @@ namespace LOGic.Tests
                     pty.Send("\x03\x0D");
                     for (int n = 0; n < 100 && got.Count < 5; n++) Thread.Sleep(50);
                     lock (got) Assert.Equal(new[] { "01", "02-03", "AB", "CD", "EF" }, got.OrderBy(s => s, StringComparer.Ordinal));
+
+                    lib.DataReceivedBinary -= binary;    // a packet that arrives while the loop waits is dropped
+                    pty.Send("\x04\x0D");
+                    Thread.Sleep(300);
+                    Assert.Equal(5, got.Count);
                 }
                 finally
                 {
