@@ -122,12 +122,12 @@ namespace LANNONOR.ComPort
         }
 
         /// <summary>
-        /// The finalizer calls Dispose(), which passes disposing = true and so touches the managed
-        /// port during finalization.
+        /// The finalizer passes disposing = false, so it leaves the managed port, which may already
+        /// be finalized, alone.
         /// </summary>
         ~Library()
         {
-            Dispose();
+            Dispose(false);
         }
 
         /// <summary>
@@ -456,11 +456,11 @@ namespace LANNONOR.ComPort
             {
                 if (disposing)
                 {
-                    _port.DotNetSerialPort.DiscardInBuffer();
+                    if (_port.IsOpen) _port.DotNetSerialPort.DiscardInBuffer();
                     _port.DotNetSerialPort.DataReceived -= new System.IO.Ports.SerialDataReceivedEventHandler(this.port_DataReceived);
                     _port.DotNetSerialPort.DataReceived -= new System.IO.Ports.SerialDataReceivedEventHandler(this.port_DataReceivedBinary);
                     rThresholdInterruptSet = false;
-                    _port.DotNetSerialPort.DiscardOutBuffer();
+                    if (_port.IsOpen) _port.DotNetSerialPort.DiscardOutBuffer();
                     _port.Close();
                     Port.Dispose();
                 }

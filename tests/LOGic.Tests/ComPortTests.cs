@@ -148,6 +148,12 @@ namespace LOGic.Tests
         }
 
         [Fact]
+        public void LibraryDisposesAPortThatIsNotOpen()
+        {
+            Assert.Null(Record.Exception(() => new Library().Dispose()));
+        }
+
+        [Fact]
         public void DataReceivedSplitsOnTheTerminator()
         {
             using (var pty = new Pty(23))
