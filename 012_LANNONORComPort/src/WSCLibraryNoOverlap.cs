@@ -51,8 +51,9 @@ namespace LANNONOR.ComPort
 		~WSCLibraryNoOverlap()
 		{  
 			// Dispose is guarded by disposedValue, so running it again from the finalizer after an
-			// explicit Dispose does nothing.
-			Dispose();
+			// explicit Dispose does nothing. The finalizer closes only the port, and leaves the
+			// Logger, which may already be finalized, alone.
+			Dispose(false);
 		}
 
 		public byte DataReceivedEventBinaryPacketTerminator { get; set; } = 0;
@@ -754,8 +755,8 @@ namespace LANNONOR.ComPort
 						LogComment("Disposing");
 						Logger.Dispose();
 					}
-					_port.Dispose();
 				}
+				_port.Dispose();
 
 				disposedValue = true;
 			}
@@ -837,7 +838,7 @@ namespace LANNONOR.ComPort
 		}
 		~Logger()
 		{
-			Dispose();
+			Dispose(false);
 		}
 
 		public void Log(Direction D, string Method, string Data)
