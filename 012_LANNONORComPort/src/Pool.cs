@@ -273,11 +273,11 @@ namespace LANNONOR.ComPort
 
         /// <summary>
         /// The last user to leave removes the port from the pool and disposes its library. Dispose
-        /// does nothing on an instance whose Setup never succeeded.
+        /// does nothing on an instance whose Setup never succeeded or that is already disposed.
         /// </summary>
         public void Dispose()
         {
-            if (_guid != Guid.Empty && !string.IsNullOrEmpty(_portName))
+            if (_portusers.ContainsKey(_guid) && !string.IsNullOrEmpty(_portName))
             {
                 _ports[_portName].instanceCount--;
                 if (_ports[_portName].instanceCount == 0)  //port is no longer used so close

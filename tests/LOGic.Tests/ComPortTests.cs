@@ -78,6 +78,7 @@ namespace LOGic.Tests
                 Assert.Equal(2, ptt.InstanceCount);
 
                 keyer.Dispose();
+                keyer.Dispose();
                 Assert.Contains("Port already open with baud rate of 9600", Setup("COM21", 4800, 0, false, false, false).ErrorMsg);
                 Assert.Contains("Port already open with stop bits of 1", Setup("COM21", 0, 2, false, false, false).ErrorMsg);
                 Pool rig = Setup("COM21", 9600, 1, false, false, false);
