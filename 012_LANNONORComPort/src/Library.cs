@@ -100,11 +100,10 @@ namespace LANNONOR.ComPort
 
         private bool _dataReceivedEventBinary;
         /// <summary>
-        /// Re-assigning RThreshold to itself reruns its setter so the handler matches the new mode.
-        /// With a positive threshold the old handler stays attached, because rThresholdInterruptSet
-        /// is already true.
+        /// Setting RThreshold to 0 and back detaches the old handler and attaches the one of the
+        /// new mode.
         /// </summary>
-        public bool DataReceivedEventBinary { get { return _dataReceivedEventBinary; } set { _dataReceivedEventBinary = value; RThreshold = RThreshold; } }
+        public bool DataReceivedEventBinary { get { return _dataReceivedEventBinary; } set { _dataReceivedEventBinary = value; int r = RThreshold; RThreshold = 0; RThreshold = r; } }
 
         private IO_SerialPort _port;
         public IPort Port { get { return _port; } }
