@@ -244,7 +244,7 @@ namespace LANNONOR.ComPort
             {
                 foreach (ManagementObject queryObj in searcher.Get())
                 {
-                    PortStatus portinfo = new PortStatus() { DeviceManagerName = queryObj.Properties["Name"].Value.ToString(), Manufacturer = queryObj.Properties["Manufacturer"].Value.ToString(), DeviceID = queryObj.Properties["DeviceID"].Value.ToString() };
+                    PortStatus portinfo = new PortStatus() { DeviceManagerName = queryObj.Properties["Name"].Value.ToString(), Manufacturer = queryObj.Properties["Manufacturer"].Value?.ToString(), DeviceID = queryObj.Properties["DeviceID"].Value.ToString() };
                     bool available = false;
                     // WSC port indexes start at 0, so COM3 is index 2.
                     if (portinfo.PortNumber.HasValue)

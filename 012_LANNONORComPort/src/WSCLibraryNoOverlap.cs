@@ -91,7 +91,7 @@ namespace LANNONOR.ComPort
 					{
 						foreach (ManagementBaseObject obj in searcher.Get().Cast<ManagementBaseObject>())
 						{
-							_portStatus = new PortStatus { DeviceManagerName = obj.Properties["Name"].Value.ToString(), Manufacturer = obj.Properties["Manufacturer"].Value.ToString(), DeviceID = obj.Properties["DeviceID"].Value.ToString(), PortAvailable = true };
+							_portStatus = new PortStatus { DeviceManagerName = obj.Properties["Name"].Value.ToString(), Manufacturer = obj.Properties["Manufacturer"].Value?.ToString(), DeviceID = obj.Properties["DeviceID"].Value.ToString(), PortAvailable = true };
 						}
 					}
 				} 
