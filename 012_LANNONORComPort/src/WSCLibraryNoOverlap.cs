@@ -122,8 +122,8 @@ namespace LANNONOR.ComPort
 				LogComment("RTS:        " + _port.RtsEnable.ToString());
 				LogComment("Overlapped: " + _port.OverlappedIO.ToString());
 				var p =  this.PortStatus;
-				LogComment("Mfgr:      " + p.Manufacturer);
-				LogComment("Device ID: " + p.DeviceID);
+				LogComment("Mfgr:      " + p?.Manufacturer);
+				LogComment("Device ID: " + p?.DeviceID);
 			}
 		}
 
