@@ -7,6 +7,7 @@ using System.Management;
 using System.Linq;
 using System.IO;
 using System.Diagnostics;
+using System.Runtime.CompilerServices;
 
 
 namespace LANNONOR.ComPort
@@ -841,6 +842,7 @@ namespace LANNONOR.ComPort
 			Dispose(false);
 		}
 
+		[MethodImpl(MethodImplOptions.Synchronized)]
 		public void Log(Direction D, string Method, string Data)
 		{
 			DateTime dt = DateTime.Now;
@@ -856,6 +858,7 @@ namespace LANNONOR.ComPort
 			lastLogTime = dt;
 		}
 
+		[MethodImpl(MethodImplOptions.Synchronized)]
 		public void Log(Direction D, string Method, byte[] Data)
 		{
 			DateTime dt = DateTime.Now;
