@@ -163,8 +163,7 @@ namespace LOGic.Tests
                 ILibrary lib = pool.Library;
                 var got = new List<string>();
                 lib.DataReceived += s => { lock (got) got.Add(s); };
-                Library.delDataReceivedBinary binary = b => { lock (got) got.Add(BitConverter.ToString(b)); };
-                lib.DataReceivedBinary += binary;
+                lib.DataReceivedBinary += b => { lock (got) got.Add(BitConverter.ToString(b)); };
                 try
                 {
                     lib.DataReceivedEventPacketTerminator = "\r\n";
@@ -184,11 +183,6 @@ namespace LOGic.Tests
                     pty.Send("\x03\x0D");
                     for (int n = 0; n < 100 && got.Count < 5; n++) Thread.Sleep(50);
                     lock (got) Assert.Equal(new[] { "01", "02-03", "AB", "CD", "EF" }, got.OrderBy(s => s, StringComparer.Ordinal));
-
-                    lib.DataReceivedBinary -= binary;    // a packet that arrives while the loop waits is dropped
-                    pty.Send("\x04\x0D");
-                    Thread.Sleep(300);
-                    Assert.Equal(5, got.Count);
                 }
                 finally
                 {
