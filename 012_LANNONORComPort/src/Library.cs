@@ -100,11 +100,10 @@ namespace LANNONOR.ComPort
 
         private bool _dataReceivedEventBinary;
         /// <summary>
-        /// Re-assigning RThreshold to itself reruns its setter so the handler matches the new mode.
-        /// With a positive threshold the old handler stays attached, because rThresholdInterruptSet
-        /// is already true.
+        /// Setting RThreshold to 0 and back detaches the old handler and attaches the one of the
+        /// new mode.
         /// </summary>
-        public bool DataReceivedEventBinary { get { return _dataReceivedEventBinary; } set { _dataReceivedEventBinary = value; RThreshold = RThreshold; } }
+        public bool DataReceivedEventBinary { get { return _dataReceivedEventBinary; } set { _dataReceivedEventBinary = value; int r = RThreshold; RThreshold = 0; RThreshold = r; } }
 
         private IO_SerialPort _port;
         public IPort Port { get { return _port; } }
@@ -122,12 +121,12 @@ namespace LANNONOR.ComPort
         }
 
         /// <summary>
-        /// The finalizer calls Dispose(), which passes disposing = true and so touches the managed
-        /// port during finalization.
+        /// The finalizer passes disposing = false, so it leaves the managed port, which may already
+        /// be finalized, alone.
         /// </summary>
         ~Library()
         {
-            Dispose();
+            Dispose(false);
         }
 
         /// <summary>
@@ -355,7 +354,7 @@ namespace LANNONOR.ComPort
 
         private void SendInterruptData(object messageObj)
         {
-            DataReceived((string)messageObj);
+            DataReceived?.Invoke((string)messageObj);
         }
 
         /// <summary>
@@ -389,7 +388,7 @@ namespace LANNONOR.ComPort
 
         private void SendInterruptDataBinary(object messageObj)
         {
-            DataReceivedBinary((byte[])messageObj);
+            DataReceivedBinary?.Invoke((byte[])messageObj);
 
         }
 
@@ -456,11 +455,11 @@ namespace LANNONOR.ComPort
             {
                 if (disposing)
                 {
-                    _port.DotNetSerialPort.DiscardInBuffer();
+                    if (_port.IsOpen) _port.DotNetSerialPort.DiscardInBuffer();
                     _port.DotNetSerialPort.DataReceived -= new System.IO.Ports.SerialDataReceivedEventHandler(this.port_DataReceived);
                     _port.DotNetSerialPort.DataReceived -= new System.IO.Ports.SerialDataReceivedEventHandler(this.port_DataReceivedBinary);
                     rThresholdInterruptSet = false;
-                    _port.DotNetSerialPort.DiscardOutBuffer();
+                    if (_port.IsOpen) _port.DotNetSerialPort.DiscardOutBuffer();
                     _port.Close();
                     Port.Dispose();
                 }

@@ -7,6 +7,7 @@ using System.Management;
 using System.Linq;
 using System.IO;
 using System.Diagnostics;
+using System.Runtime.CompilerServices;
 
 
 namespace LANNONOR.ComPort
@@ -51,8 +52,9 @@ namespace LANNONOR.ComPort
 		~WSCLibraryNoOverlap()
 		{  
 			// Dispose is guarded by disposedValue, so running it again from the finalizer after an
-			// explicit Dispose does nothing.
-			Dispose();
+			// explicit Dispose does nothing. The finalizer closes only the port, and leaves the
+			// Logger, which may already be finalized, alone.
+			Dispose(false);
 		}
 
 		public byte DataReceivedEventBinaryPacketTerminator { get; set; } = 0;
@@ -90,7 +92,7 @@ namespace LANNONOR.ComPort
 					{
 						foreach (ManagementBaseObject obj in searcher.Get().Cast<ManagementBaseObject>())
 						{
-							_portStatus = new PortStatus { DeviceManagerName = obj.Properties["Name"].Value.ToString(), Manufacturer = obj.Properties["Manufacturer"].Value.ToString(), DeviceID = obj.Properties["DeviceID"].Value.ToString(), PortAvailable = true };
+							_portStatus = new PortStatus { DeviceManagerName = obj.Properties["Name"].Value.ToString(), Manufacturer = obj.Properties["Manufacturer"].Value?.ToString(), DeviceID = obj.Properties["DeviceID"].Value.ToString(), PortAvailable = true };
 						}
 					}
 				} 
@@ -121,8 +123,8 @@ namespace LANNONOR.ComPort
 				LogComment("RTS:        " + _port.RtsEnable.ToString());
 				LogComment("Overlapped: " + _port.OverlappedIO.ToString());
 				var p =  this.PortStatus;
-				LogComment("Mfgr:      " + p.Manufacturer);
-				LogComment("Device ID: " + p.DeviceID);
+				LogComment("Mfgr:      " + p?.Manufacturer);
+				LogComment("Device ID: " + p?.DeviceID);
 			}
 		}
 
@@ -322,17 +324,17 @@ namespace LANNONOR.ComPort
 		}
 
 		/// <summary>
-		/// Runs on a worker thread. DataReceived is read at call time, so it must still have a
-		/// handler when the thread runs.
+		/// Runs on a worker thread. DataReceived is read at call time, so data that arrives after
+		/// the last handler is removed is dropped.
 		/// </summary>
 		public void SendInterruptData(object Data)
 		{
-			DataReceived((string)Data);
+			DataReceived?.Invoke((string)Data);
 		}
 
 		public void SendInterruptDataBinary(object Data)
 		{
-			DataReceivedBinary((byte[])Data);
+			DataReceivedBinary?.Invoke((byte[])Data);
 		}
 
 		public bool TimedOut
@@ -351,14 +353,15 @@ namespace LANNONOR.ComPort
 			}
 			set
 			{
-				_log = value;
 				// The log file is created on first enable using the current PortName, so PortName
-				// should be set before logging is turned on.
+				// should be set before logging is turned on. If it cannot be created, the exception
+				// leaves Log off.
 				if (value && Logger == null)
 				{
 					Logger = new Logger(_port.PortName);
 					Logger.ShowAsciiOfBinaryInLog = ShowAsciiOfBinaryInLog;
 				}
+				_log = value;
 			}
 		}
 
@@ -753,8 +756,8 @@ namespace LANNONOR.ComPort
 						LogComment("Disposing");
 						Logger.Dispose();
 					}
-					_port.Dispose();
 				}
+				_port.Dispose();
 
 				disposedValue = true;
 			}
@@ -810,8 +813,8 @@ namespace LANNONOR.ComPort
 			if (sw == null)
 			{
 				var i = 1;
-				// Tries "<port>_Log_2.txt", "_Log_3.txt" and so on until a file can be opened for
-				// appending. The loop has no upper bound.
+				// Tries "<port>_Log_2.txt", "_Log_3.txt" and so on while each file is in use; a
+				// folder that cannot be written to ends the loop with openFile's exception.
 				while (sw == null)
 				{
 					i++;
@@ -828,17 +831,18 @@ namespace LANNONOR.ComPort
 			{
 				retVal = File.AppendText(fileName);
 			}
-			catch (Exception)
+			catch (IOException)
 			{
-				// Do nothing!
+				// In use by another writer: the caller tries the next name.
 			}
 			return retVal;
 		}
 		~Logger()
 		{
-			Dispose();
+			Dispose(false);
 		}
 
+		[MethodImpl(MethodImplOptions.Synchronized)]
 		public void Log(Direction D, string Method, string Data)
 		{
 			DateTime dt = DateTime.Now;
@@ -854,6 +858,7 @@ namespace LANNONOR.ComPort
 			lastLogTime = dt;
 		}
 
+		[MethodImpl(MethodImplOptions.Synchronized)]
 		public void Log(Direction D, string Method, byte[] Data)
 		{
 			DateTime dt = DateTime.Now;
