@@ -1,3 +1,4 @@
+using System;
 using LANNONOR.LOGic;
 using Xunit;
 
@@ -18,6 +19,17 @@ namespace LOGic.Tests
             LatLon p = w.LatLonAtDestination(w.Bearing, w.DXKm);
             Assert.InRange(p.Lat, 40.6, 40.8);
             Assert.InRange(p.Lon, -74.1, -73.9);
+        }
+
+        [Fact]
+        public void SameAndOppositePointsGiveADistance()
+        {
+            // Rounding takes the arc cosine's argument just past 1 and -1 here.
+            var w = new WhereItIs(-74.6, 9.7);
+            w.SetCoords(-74.6, 9.7);
+            Assert.Equal(0, w.DXMiles);
+            w.SetCoords(74.6, -170.3);
+            Assert.Equal(Math.PI * 3959.0, w.DXMiles, 6);
         }
 
         [Fact]

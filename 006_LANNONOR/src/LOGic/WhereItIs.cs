@@ -139,8 +139,9 @@ namespace LANNONOR.LOGic
             double lat2 = LatThereRadians;
             double dlon = (LonThereRadians - LonHereRadians);
             // Spherical law of cosines with an earth radius of 3959 miles; identical points give
-            // Acos(1), so 0. Rounding can push the argument just above 1, making Acos return NaN.
-            DXMiles = Math.Acos(Math.Sin(lat1) * Math.Sin(lat2) + Math.Cos(lat1) * Math.Cos(lat2) * Math.Cos(dlon)) * 3959.0;
+            // Acos(1), so 0. Rounding can push the argument just past 1 (or -1 for antipodes), so it
+            // is held to [-1, 1], where Acos gives no NaN.
+            DXMiles = Math.Acos(Math.Max(-1.0, Math.Min(1.0, Math.Sin(lat1) * Math.Sin(lat2) + Math.Cos(lat1) * Math.Cos(lat2) * Math.Cos(dlon)))) * 3959.0;
         }
 
         public void CalcBearing()
