@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using CookComputing.XmlRpc;
 using LANNONOR.UtilFunctions;
 
@@ -76,28 +77,28 @@ namespace LANNONOR.LOGic.FLDigi
         String get_serial_number_sent();
 
         [XmlRpcMethod("log.set_call")]
-        String set_call();
+        String set_call(String Call);
 
         [XmlRpcMethod("log.set_exchange")]
-        String set_exchange();
+        String set_exchange(String Exchange);
 
         [XmlRpcMethod("log.set_locator")]
-        String set_locator();
+        String set_locator(String Locator);
 
         [XmlRpcMethod("log.set_name")]
-        String set_name();
+        String set_name(String Name);
 
         [XmlRpcMethod("log.set_qth")]
-        String set_qth();
+        String set_qth(String QTH);
 
         [XmlRpcMethod("log.set_rst_in")]
-        String set_rst_in();
+        String set_rst_in(String RST);
 
         [XmlRpcMethod("log.set_rst_out")]
-        String set_rst_out();
+        String set_rst_out(String RST);
 
         [XmlRpcMethod("log.set_serial_number")]
-        String set_serial_number();
+        String set_serial_number(String SerialNumber);
     }
 
     public interface TextProxy : IXmlRpcProxy
@@ -361,9 +362,9 @@ namespace LANNONOR.LOGic.FLDigi
             {
                 Decimal val = 0;
                 // The log frequency arrives as text; an empty or non-numeric string yields null
-                // rather than an exception. TryParse uses the current culture, so the decimal
-                // separator follows the machine settings.
-                if (Decimal.TryParse(_ifc.Log.get_frequency(), out val))
+                // rather than an exception. The server writes a dot as the decimal separator, so it
+                // is read in the invariant culture whatever the machine settings.
+                if (Decimal.TryParse(_ifc.Log.get_frequency(), NumberStyles.Number, CultureInfo.InvariantCulture, out val))
                     return (val / 1000);    // Hz ==> kHz
 
                 return null;
@@ -404,9 +405,9 @@ namespace LANNONOR.LOGic.FLDigi
 
             public double set_frequency(double mHz)
             {
-                // The argument is scaled to Hz before sending, e.g. 14.07 becomes 14070000. The
-                // returned value is passed back unscaled, so it is in the server's units, not MHz.
-                return (_ifc.Main.set_frequeny(mHz * 1E6)); // convert from mHz
+                // The argument is scaled to Hz before sending, e.g. 14.07 becomes 14070000, and the
+                // returned value is scaled back to MHz, as get_frequency does.
+                return (_ifc.Main.set_frequeny(mHz * 1E6) / 1E6); // convert from and to mHz
             }
 
             public String get_trx_state()

@@ -76,7 +76,7 @@ namespace LOGic.Tests
             Assert.Equal(new[] { "USB", "  " }, ifc.Rig.get_modes());
 
             Reply("main.set_frequency", "<double>7035000.000000</double>");
-            Assert.Equal(7035000, ifc.LOGic.main.set_frequency(14.07));
+            Assert.Equal(7.035, ifc.LOGic.main.set_frequency(14.07));
             Assert.Contains("<value><double>14070000</double></value>", Request(3));
 
             Reply("text.add_tx_bytes", "");
@@ -96,6 +96,10 @@ namespace LOGic.Tests
 
             Reply("main.get_trx_state", "<boolean>1</boolean>");
             Assert.Throws<InvalidCastException>(() => ifc.Main.get_trx_state());
+
+            Reply("log.set_call", "");
+            Assert.Equal("", ifc.Log.set_call("W1AW"));
+            Assert.Contains("<params><param><value><string>W1AW</string></value></param></params>", Request(9));
         }
 
         [Fact]
@@ -140,6 +144,10 @@ namespace LOGic.Tests
             Assert.Equal(14.0715m, ifc.LOGic.log.get_frequency());
             Reply("log.get_frequency", "");
             Assert.Null(ifc.LOGic.log.get_frequency());
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");    // the server's dot is no group separator here
+            Reply("log.get_frequency", "14071.500");
+            Assert.Equal(14.0715m, ifc.LOGic.log.get_frequency());
+            Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
 
             Reply("main.get_frequency", "<double>14070000.000000</double>");
             Assert.Equal(14.07, ifc.LOGic.main.get_frequency());
