@@ -88,11 +88,11 @@ namespace LANNONOR.LOGic.Userfields
                             // Each field name may appear only once among the user-defined,
                             // non-calculated fields. Otherwise the definitions become ambiguous
                             // and loading the data source fails.
-                            if (LOGicFieldsTable.ContainsKey(record.Name))
+                            if (LOGicFieldsTable.ContainsKey(record.Name.ToUpper()))
                             {
                                 throw new Exception("Duplicate field name in LogFields table: " + record.Name + " Please go to tools/setup/log fields, spotting, and awards tracking, and delete all but one " + record.ADIFName + " entry.");
                             }
-                            LOGicFieldsTable.Add(record.Name, new UserDefinedFieldInfo { Name = record.Name.ToUpper(), ADIFName = record.ADIFName, User = record.User, Type = record.Type, Upshift = record.Upshift, Enabled = record.Enabled, DXCCState = record.DXCCState });
+                            LOGicFieldsTable.Add(record.Name.ToUpper(), new UserDefinedFieldInfo { Name = record.Name.ToUpper(), ADIFName = record.ADIFName, User = record.User, Type = record.Type, Upshift = record.Upshift, Enabled = record.Enabled, DXCCState = record.DXCCState });
                         }
                     }
                 }
@@ -276,7 +276,7 @@ namespace LANNONOR.LOGic.Userfields
         }
         public bool UpdateFieldIfNotExist(string Fieldname, string Fieldvalue)
         {
-            Fieldname = Fieldname.Trim();
+            Fieldname = Fieldname.Trim().ToUpper();
             Fieldvalue = Fieldvalue.Trim();
 
             Field currentField;
@@ -317,9 +317,8 @@ namespace LANNONOR.LOGic.Userfields
                 currentField = new Field { Name = Fieldname, StringRepresentation = Fieldvalue };
             }
 
-            // Definitions are keyed by the field name as stored in Logfields, while the lookup
-            // upper-cases the name. A field defined in mixed case is therefore not found and is
-            // handled as a plain "C" field.
+            // Definitions are keyed by the upper-cased field name, as the lookup upper-cases the
+            // name, so a field defined in mixed case is found too.
             UserDefinedFieldInfo ft = GetLOGicFieldInfo(Fieldname);
             if (ft != null)
             {
@@ -336,13 +335,12 @@ namespace LANNONOR.LOGic.Userfields
                         // If a value does not parse as a number, Value and StringRepresentation
                         // keep whatever they held before. For a new field that is the raw text,
                         // with a null Value.
-                        if (Double.TryParse(Fieldvalue, out dVal))
+                        if (Double.TryParse(Fieldvalue, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out dVal))
                         {
                             currentField.Value = dVal;
-                            // The number is written back in the current culture. For example,
-                            // "1.50" becomes "1.5", or it uses a comma in cultures that use a
-                            // comma as the decimal separator.
-                            currentField.StringRepresentation = dVal.ToString();
+                            // The number is read and written back with a dot in every culture, so
+                            // the record reads the same anywhere. For example, "1.50" becomes "1.5".
+                            currentField.StringRepresentation = dVal.ToString(CultureInfo.InvariantCulture);
                         }
                         break;
                     case "I":

@@ -1,4 +1,6 @@
 using System;
+using System.Globalization;
+using System.Threading;
 using LANNONOR.LOGic.Userfields;
 using Xunit;
 
@@ -55,6 +57,37 @@ namespace LOGic.Tests
                 Assert.Null(u.GetField("STATE").Name);
                 Assert.False(u.RenameField("POWER", "DIST"));
                 Assert.False(u.RenameField("NONE", "X"));
+            }
+        }
+
+        [Fact]
+        public void NamesMatchDefinitionsAndFieldsInAnyCase()
+        {
+            using (var db = new TempLogDatabase(Fields + "INSERT INTO LOGFIELDS (Field_Name, Field_Type, User, Upshift, Enabled) VALUES ('Award', 'C', 1, 1, 1);"))
+            {
+                var u = new Userfields { DataSource = db.Path };
+                u.LoadUserfields("AWARD:was|POWER:5|");
+                Assert.Equal("WAS", u.GetField("AWARD").Value);
+                Assert.False(u.UpdateFieldIfNotExist("power", "10"));
+                Assert.Equal("AWARD:WAS|POWER:5|", u.RawUserfields);
+            }
+        }
+
+        [Fact]
+        public void DecimalsReadAndWriteTheSameInACommaCulture()
+        {
+            using (var db = new TempLogDatabase(Fields))
+            {
+                var u = new Userfields { DataSource = db.Path };
+                CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+                Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+                try
+                {
+                    u.LoadUserfields("POWER:5.50|");
+                    Assert.Equal(5.5, u.GetField("POWER").Value);
+                    Assert.Equal("POWER:5.5|", u.RawUserfields);
+                }
+                finally { Thread.CurrentThread.CurrentCulture = culture; }
             }
         }
 
