@@ -121,10 +121,10 @@ namespace LANNONOR.Utils
         #region P/Invoke declarations go here
         /// <summary>
         /// The managed method of the same name differs only by return type and parameter type, so
-        /// calls with an IntPtr and an out argument resolve here.
+        /// calls with an IntPtr and a ref argument resolve here.
         /// </summary>
         [DllImport("user32.dll", SetLastError = true)]
-        static extern bool GetWindowPlacement(IntPtr hDc, out Win32WindowPlacement placementInfo);
+        static extern bool GetWindowPlacement(IntPtr hDc, ref Win32WindowPlacement placementInfo);
         [DllImport("user32.dll", SetLastError = true)]
         static extern bool GetClientRect(IntPtr hDc, out Win32Rect rect);
         #endregion
@@ -198,10 +198,12 @@ namespace LANNONOR.Utils
         [System.Runtime.InteropServices.ComVisible(false)]
         public void GetWindowPlacement(IntPtr hWnd)
         {
-            Win32WindowPlacement p;
+            Win32WindowPlacement p = new Win32WindowPlacement();
+            p.length = (uint)Marshal.SizeOf(p);
             // Only the restored rectangle is read, so a minimized or maximized window still
-            // reports the place it returns to on restore.
-            GetWindowPlacement(hWnd, out p);
+            // reports the place it returns to on restore. A failed call throws rather than
+            // reporting zeros.
+            if (!GetWindowPlacement(hWnd, ref p)) throw new System.ComponentModel.Win32Exception();
 
             _Top= p.normalPosition.top;
             _Left = p.normalPosition.left;
@@ -216,7 +218,7 @@ namespace LANNONOR.Utils
             Win32Rect c;
             // The client rectangle is relative to the window, with left and top at zero, so only
             // its size is kept.
-            GetClientRect(hWnd, out c);
+            if (!GetClientRect(hWnd, out c)) throw new System.ComponentModel.Win32Exception();
 
             _ClientHeight = c.Height;
             _ClientWidth = c.Width;

@@ -1,3 +1,4 @@
+using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using LANNONOR.Utils;
@@ -23,6 +24,12 @@ namespace LOGic.Tests
                 Assert.InRange(p.Width, f.ClientSize.Width, f.Width);
                 Assert.InRange(p.Height, f.ClientSize.Height, f.Height);
             }
+        }
+
+        [Fact]
+        public void GetAllOfNoWindowThrows()
+        {
+            Assert.Throws<Win32Exception>(() => new WindowPlacement().GetAll(0));
         }
     }
 }
