@@ -129,11 +129,19 @@ namespace LANNONOR.LOGic.RotorIfc
             // Rounded to whole degrees because LastDirection is an integer.
             int Direction = Convert.ToInt32(Math.Round(deg, 0));
 
+            // A turn still being watched is ended first (its worker sends the stop), so its worker
+            // neither stops nor disposes the turn started here.
+            if (monitorAiming != null && monitorAiming.IsBusy)
+            {
+                monitorAiming.CancelAsync();
+                while (monitorAiming.IsBusy) Thread.Sleep(50);
+            }
+
             // The sign of delta picks the turning direction; no wrap across north is considered,
             // so 350 to 10 gives -340 and a counter-clockwise turn.
             int delta = Direction - LastDirection;
 
-            // Within 10 degrees no command is sent and no monitor is started.
+            // Within 10 degrees no turn command is sent and no monitor is started.
             if (Math.Abs(delta) <= TOLERANCEWINDOW)
             {
                 pooledPort.Library.LogComment(string.Format("Turning to {0} from {1}. Difference {2}. Within tolerance window of {3}. Simply returning.", Direction, LastDirection, delta, TOLERANCEWINDOW));

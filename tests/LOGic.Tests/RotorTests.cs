@@ -125,6 +125,15 @@ namespace LOGic.Tests
                 rotor.Aim_Short(300, 0);
                 Assert.Equal("RO2;", command(95));
                 Assert.Equal("RO0;", command(330));   // passed the target
+                rotor.Aim_Short(90, 0);
+                Assert.Equal("RO1;", command(330));
+                Assert.Equal("RO;", Expect(pty, 3));
+                pty.Send("RO0200000;");
+                Thread.Sleep(200);
+                rotor.Aim_Short(300, 0);          // while turning: that turn stops, then this one starts
+                Assert.Equal("RO0;", command(200));
+                Assert.Equal("RO2;", command(200));
+                Assert.Equal("RO0;", command(300));
             }
         }
 
