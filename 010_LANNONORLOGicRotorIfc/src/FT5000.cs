@@ -96,10 +96,11 @@ namespace LANNONOR.LOGic.RotorIfc
                     pooledPort.Library.Write("RO;");
                     string resp = pooledPort.Library.ReadTo(";");
                     // Only complete 9-character replies are accepted, and the heading is
-                    // characters 3 to 5; other lengths keep the previous value.
-                    if (resp.Length == 9)
+                    // characters 3 to 5; other lengths or a non-numeric heading keep the
+                    // previous value.
+                    if (resp.Length == 9 && int.TryParse(resp.Substring(3,3), out int heading))
                     {
-                        LastDirection = Convert.ToInt32(resp.Substring(3,3));
+                        LastDirection = heading;
                     }
                 }
             };

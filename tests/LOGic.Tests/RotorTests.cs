@@ -113,6 +113,8 @@ namespace LOGic.Tests
                     }
                 };
                 Assert.Equal("RO;", Expect(pty, 3));
+                pty.Send("RO0x2y000;");           // not a number: polling goes on
+                Assert.Equal("RO;", Expect(pty, 3));
                 pty.Send("RO0200000;");
                 Thread.Sleep(200);
                 Assert.Equal(200, rotor.Read());
