@@ -44,12 +44,12 @@ def command(c):
     elif model.startswith("M2_2800"):
         if c == "S":
             target = None
-            reply("A=%d 0\r" % round(heading))
+            reply("A=%d 0\n" % round(heading))
         elif c == "A":
             target = None                     # deceleration to a stop, no reply
         elif c.startswith("A"):
             target = float(c[1:])
-            reply("A=%d %d\r" % (round(heading), round(target - heading)))
+            reply("A=%d %d\n" % (round(heading), round(target - heading)))
     elif model == "FT5000":
         if c == "RO":
             # nine characters before ';', the heading in characters 3-5

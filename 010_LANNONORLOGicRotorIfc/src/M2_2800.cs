@@ -70,12 +70,12 @@ namespace LANNONOR.LOGic.RotorIfc
         }
 
         /// <summary>
-        /// Raise a data event for each CR-terminated reply from the rotator
+        /// Raise a data event for each linefeed-terminated reply from the rotator
         /// </summary>
         protected override void OnSetup()
         {
-            // Replies end in CR, so each complete reply raises one DataReceived call.
-            pooledPort.Library.DataReceivedEventPacketTerminator = "\r";
+            // Replies end in a linefeed, so each complete reply raises one DataReceived call.
+            pooledPort.Library.DataReceivedEventPacketTerminator = "\n";
             pooledPort.Library.DataReceived += 
                 new LANNONOR.ComPort.Library.delDataReceived(Library_DataReceived);
             

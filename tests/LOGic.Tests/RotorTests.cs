@@ -87,7 +87,7 @@ namespace LOGic.Tests
                 rotor.Aim_Short(120, 0);
                 Assert.Equal("A120\r", Expect(pty, 5));
                 Assert.Equal(120, rotor.Read());
-                pty.Send("A=300 -180\r");
+                pty.Send("A=300 -180\n");         // replies end in a linefeed
                 for (int n = 0; n < 20 && rotor.Read() != 300; n++) Thread.Sleep(50);
                 Assert.Equal(300, rotor.Read());
                 rotor.Stop();
