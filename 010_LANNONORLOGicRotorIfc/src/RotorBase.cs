@@ -103,8 +103,8 @@ namespace LANNONOR.LOGic.RotorIfc
                         _EventHandler.SendHeading(
                             mod(Last_Set_Dir - Offset - (IsReverse ? 180.0 : 0.0), 360.0));
                     }
-                    // Setting true twice creates a second timer, and the first one is never
-                    // released.
+                    // Setting true again keeps the timer already running.
+                    if (pollTimer != null) return;
                     pollTimer = new System.Timers.Timer(1000);
                     pollTimer.Elapsed += onPollTimer;
                     pollTimer.Enabled = true;

@@ -151,8 +151,11 @@ namespace LOGic.Tests
                 rotor.Poll = true;
                 for (int n = 0; n < 200 && headings.Count < 2; n++) Thread.Sleep(50);
                 Thread.Sleep(1500);                // one more poll, at the target: no event
+                rotor.Poll = true;                 // again: the heading now, and still one timer
                 rotor.Poll = false;
-                lock (headings) Assert.Equal(new double[] { 185, 190 }, headings);
+                rotor.Aim_Short(200, 0);
+                Thread.Sleep(1500);                // polling is off: the turn raises nothing
+                lock (headings) Assert.Equal(new double[] { 185, 190, 190 }, headings);
             }
         }
     }
