@@ -218,6 +218,8 @@ namespace LANNONOR.LOGic.RotorIfc
             // Converts to the rotor frame in [0,360), e.g. deg 350, offset 20, reversed gives 190.
             Last_Set_Dir = mod(deg + pOffset +
                 (IsReverse ? 180 : 0), 360);
+            // Kept apart, as a poll before the pause below overwrites Last_Set_Dir with the reading.
+            double target = Last_Set_Dir;
 
             // Aim may block or sleep, so it runs off the caller's thread while polling is paused
             // to avoid interleaving on the port.
@@ -228,7 +230,7 @@ namespace LANNONOR.LOGic.RotorIfc
                                 {
                                     pollTimer.Stop();
                                 }
-                                Aim(Last_Set_Dir);
+                                Aim(target);
                                 if (_poll == true)
                                 {
                                     pollTimer.Start();
@@ -243,6 +245,7 @@ namespace LANNONOR.LOGic.RotorIfc
             // Long path is the short-path heading plus 180, e.g. deg 30 with offset 0 gives 210.
             Last_Set_Dir = mod(deg + pOffset +
                 (IsReverse ? 180 : 0) + 180, 360);
+            double target = Last_Set_Dir;
 
             aimingThread = new Thread(new ThreadStart(
                             delegate
@@ -252,7 +255,7 @@ namespace LANNONOR.LOGic.RotorIfc
                                     pollTimer.Stop();
                                 }
 
-                                Aim(Last_Set_Dir);
+                                Aim(target);
 
                                 if (_poll == true)
                                 {
