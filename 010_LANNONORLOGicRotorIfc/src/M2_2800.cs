@@ -97,11 +97,12 @@ namespace LANNONOR.LOGic.RotorIfc
             {
                 string dir =
                     Data.Substring(2).TrimStart();
-                if (dir.IndexOf(' ') > 0)
+                // A heading that is not a number is skipped: thrown here, it would end the program
+                // from the receive loop's thread.
+                if (dir.IndexOf(' ') > 0 &&
+                    double.TryParse(dir.Substring(0, dir.IndexOf(' ')), out double heading))
                 {
-                    // double.Parse throws on text that is not a number, and the exception goes to
-                    // the caller of this handler.
-                    Last_Set_Dir = double.Parse(dir.Substring(0, dir.IndexOf(' ')));
+                    Last_Set_Dir = heading;
                 }
             }
 
