@@ -87,7 +87,7 @@ namespace LOGic.Tests
                 rotor.Aim_Short(120, 0);
                 Assert.Equal("A120\r", Expect(pty, 5));
                 Assert.Equal(120, rotor.Read());
-                pty.Send("A=300 -180\r");
+                pty.Send("A=300 -180\n");         // replies end in a linefeed
                 for (int n = 0; n < 20 && rotor.Read() != 300; n++) Thread.Sleep(50);
                 Assert.Equal(300, rotor.Read());
                 rotor.Stop();
@@ -113,6 +113,8 @@ namespace LOGic.Tests
                     }
                 };
                 Assert.Equal("RO;", Expect(pty, 3));
+                pty.Send("RO0x2y000;");           // not a number: polling goes on
+                Assert.Equal("RO;", Expect(pty, 3));
                 pty.Send("RO0200000;");
                 Thread.Sleep(200);
                 Assert.Equal(200, rotor.Read());
@@ -125,6 +127,15 @@ namespace LOGic.Tests
                 rotor.Aim_Short(300, 0);
                 Assert.Equal("RO2;", command(95));
                 Assert.Equal("RO0;", command(330));   // passed the target
+                rotor.Aim_Short(90, 0);
+                Assert.Equal("RO1;", command(330));
+                Assert.Equal("RO;", Expect(pty, 3));
+                pty.Send("RO0200000;");
+                Thread.Sleep(200);
+                rotor.Aim_Short(300, 0);          // while turning: that turn stops, then this one starts
+                Assert.Equal("RO0;", command(200));
+                Assert.Equal("RO2;", command(200));
+                Assert.Equal("RO0;", command(300));
             }
         }
 
@@ -140,8 +151,11 @@ namespace LOGic.Tests
                 rotor.Poll = true;
                 for (int n = 0; n < 200 && headings.Count < 2; n++) Thread.Sleep(50);
                 Thread.Sleep(1500);                // one more poll, at the target: no event
+                rotor.Poll = true;                 // again: the heading now, and still one timer
                 rotor.Poll = false;
-                lock (headings) Assert.Equal(new double[] { 185, 190 }, headings);
+                rotor.Aim_Short(200, 0);
+                Thread.Sleep(1500);                // polling is off: the turn raises nothing
+                lock (headings) Assert.Equal(new double[] { 185, 190, 190 }, headings);
             }
         }
     }
