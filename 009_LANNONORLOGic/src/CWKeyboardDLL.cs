@@ -235,8 +235,13 @@ namespace LANNONOR.LOGic
             if (!String.IsNullOrEmpty(keyPortName) && keyLine != SerialLines.none)
             {
                 keyPooledPort = new Pool();
-                keyPooledPort.Setup(keyPortName, 0, 0, "Keyer (" + keyLine.ToString() + ")",
-                    keyLine == SerialLines.DTR, keyLine == SerialLines.RTS, true, false);
+                if (!keyPooledPort.Setup(keyPortName, 0, 0, "Keyer (" + keyLine.ToString() + ")",
+                    keyLine == SerialLines.DTR, keyLine == SerialLines.RTS, true, false))
+                {
+                    _setupErrorMessage = keyPooledPort.ErrorMsg;
+                    keyPooledPort = null;
+                    return false;
+                }
                 keyComPort = keyPooledPort.Library.Port;
                 keyIO.ComPort = keyComPort;
                 if (keyLine == SerialLines.DTR)
@@ -260,6 +265,7 @@ namespace LANNONOR.LOGic
                     pttLine == SerialLines.DTR, pttLine == SerialLines.RTS, false, false))
                 {
                     _setupErrorMessage = pttPooledPort.ErrorMsg;
+                    pttPooledPort = null;
                     return false;
                 }
                 pttComPort = pttPooledPort.Library.Port;

@@ -136,6 +136,28 @@ namespace LOGic.Tests
         }
 
         [Fact]
+        public void SetupFailures()
+        {
+            using (new Pty(44))
+            {
+                var events = new List<string>();
+                var cw = new CWKeyboard();
+                cw.OnFinish += () => { lock (events) { events.Add("finish"); Monitor.PulseAll(events); } };
+                Assert.False(cw.Setup("COM77", SerialLines.DTR, "", SerialLines.none));
+                Assert.StartsWith("Error opening COM77", cw.SetupErrorMessage);
+                Assert.False(cw.Setup("COM44", SerialLines.DTR, "COM78", SerialLines.RTS));
+                Assert.Equal("", cw.pttPort);
+                lock (events)
+                {
+                    cw.Add("E");
+                    Assert.True(Monitor.Wait(events, 5000));
+                }
+                cw.Dispose();
+                Assert.Single(File.ReadAllLines(trace), l => l.EndsWith("COM44 DTR 1"));
+            }
+        }
+
+        [Fact]
         public void BackspacePauseAndTune()
         {
             using (new Pty(43))
