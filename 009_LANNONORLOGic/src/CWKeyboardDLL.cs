@@ -132,8 +132,11 @@ namespace LANNONOR.LOGic
             get { return _paused; }
             set
             {
-                if (_running)
+                if (_running && _paused != value)
                 {
+                    // A paused sender returns after its current character; it is waited for, so
+                    // only one sender resumes.
+                    if (!value) t.Join();
                     _paused = value;
 
                     if (!_paused)
@@ -304,6 +307,8 @@ namespace LANNONOR.LOGic
                 {
                     CurrentProcess.PriorityClass = ProcessPriorityClass.AboveNormal;
                 }
+                // Set before the sender runs, so an Add meanwhile starts no second sender.
+                _running = true;
                 t = new Thread(new ThreadStart(cwkbd));
                 t.Priority = ThreadPriority.Highest;
                 t.Start();
@@ -312,13 +317,20 @@ namespace LANNONOR.LOGic
         }
         /// <summary>
         /// Resets both pointers so the sender's loop condition fails. It then waits for that
-        /// thread, unless it is called from the sender itself.
+        /// thread, unless it is called from the sender itself. A paused run ends here: PTT drops
+        /// and the next Add starts a sender.
         /// </summary>
         public void clearBuffer()
         {
             inPtr = -1;
             outPtr = 0;
             if (t != null && t != Thread.CurrentThread) t.Join();
+            if (_paused)
+            {
+                if (pttPooledPort != null) ptt(false);
+                _running = false;
+                _paused = false;
+            }
         }
         private void delay_callback(long clicks)
         {
@@ -375,9 +387,18 @@ namespace LANNONOR.LOGic
         }
         private void cwkbd()
         {
-            // Returns when the buffer is empty or fully consumed. In that case _running stays
-            // false and OnFinish does not fire.
-            if (outPtr > inPtr || inPtr == -1) return; //there is nothing in the buffer
+            // Returns when the buffer is empty or fully consumed, without OnFinish. What Start or a
+            // resume raised (PTT, priority, _running) is dropped again.
+            if (outPtr > inPtr || inPtr == -1) //there is nothing in the buffer
+            {
+                using (Process CurrentProcess = Process.GetCurrentProcess())
+                {
+                    CurrentProcess.PriorityClass = ProcessPriorityClass.Normal;
+                }
+                if (pttPooledPort != null) ptt(false);
+                _running = false;
+                return;
+            }
 
             _running = true;
             // Leading spaces and CRs are dropped before the first character, so sending does not

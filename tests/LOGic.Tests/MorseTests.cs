@@ -158,6 +158,21 @@ namespace LOGic.Tests
         }
 
         [Fact]
+        public void AddAfterTheTextIsSent()
+        {
+            using (new Pty(45))
+            {
+                var events = new List<string>();
+                CWKeyboard cw = Keyer("COM45", events);
+                cw.Add("");
+                Thread.Sleep(300);
+                Assert.False(cw.Running);
+                Assert.EndsWith("COM45 RTS 0", File.ReadAllLines(trace).Last(l => l.Contains("COM45 RTS")));
+                cw.Dispose();
+            }
+        }
+
+        [Fact]
         public void BackspacePauseAndTune()
         {
             using (new Pty(43))
@@ -170,6 +185,7 @@ namespace LOGic.Tests
                     cw.Add("EEEE");
                     Assert.True(cw.Backspace());
                     while (!cw.Running) Thread.Sleep(10);
+                    cw.Paused = false;   // not paused: starts no second sender
                     cw.Paused = true;
                     Thread.Sleep(1500);
                     Assert.True(cw.Running);
@@ -184,6 +200,16 @@ namespace LOGic.Tests
                 cw.Tune = false;
                 Assert.EndsWith("COM43 DTR 0", File.ReadAllLines(trace).Last(l => l.Contains("COM43 DTR")));
                 Assert.EndsWith("COM43 RTS 0", File.ReadAllLines(trace).Last(l => l.Contains("COM43 RTS")));
+                lock (events)
+                {
+                    cw.Add("EE");
+                    cw.Paused = true;
+                    Thread.Sleep(700);
+                    cw.clearBuffer();   // ends the paused run: the next Add sends
+                    cw.Add("T");
+                    Assert.True(Monitor.Wait(events, 5000));
+                }
+                Assert.Equal(6, File.ReadAllLines(trace).Count(l => l.EndsWith("COM43 DTR 1")));
                 cw.Dispose();
             }
         }
