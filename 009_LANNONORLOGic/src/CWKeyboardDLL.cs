@@ -194,12 +194,18 @@ namespace LANNONOR.LOGic
         }
 
         /// <summary>
-        /// Appends raw bytes at inPtr and starts sending if idle. Characters are cast to a byte, so
-        /// anything above 0xFF loses its high bits.
+        /// Appends raw bytes at inPtr and starts sending if idle; an idle buffer whose text is all
+        /// sent starts over at its beginning. Characters are cast to a byte, so anything above 0xFF
+        /// loses its high bits.
         /// </summary>
         public void Add(string s)
         {
             char[] chars = s.ToCharArray();
+            if (!_running && outPtr > inPtr)
+            {
+                inPtr = -1;
+                outPtr = 0;
+            }
             for (int i = 0; i < s.Length; i++)
                 kbdBuffer[++inPtr] = (Byte)chars[i];
 
@@ -208,7 +214,7 @@ namespace LANNONOR.LOGic
         public Boolean Backspace()
         {
             // Only characters not yet taken by the sender can be removed.
-            if (outPtr == inPtr || inPtr == -1) return false;
+            if (outPtr >= inPtr || inPtr == -1) return false;
             inPtr--;
             return true;
         }

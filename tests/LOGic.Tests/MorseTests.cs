@@ -164,6 +164,13 @@ namespace LOGic.Tests
             {
                 var events = new List<string>();
                 CWKeyboard cw = Keyer("COM45", events);
+                lock (events)
+                    for (int i = 0; i < 2; i++)   // more than the buffer holds in all
+                    {
+                        cw.Add(new string(' ', 6000));
+                        Assert.True(Monitor.Wait(events, 5000));
+                    }
+                Assert.False(cw.Backspace());
                 cw.Add("");
                 Thread.Sleep(300);
                 Assert.False(cw.Running);
@@ -200,8 +207,13 @@ namespace LOGic.Tests
                 cw.Tune = false;
                 Assert.EndsWith("COM43 DTR 0", File.ReadAllLines(trace).Last(l => l.Contains("COM43 DTR")));
                 Assert.EndsWith("COM43 RTS 0", File.ReadAllLines(trace).Last(l => l.Contains("COM43 RTS")));
+                cw.Add("EE");
+                Thread.Sleep(100);
+                cw.clearBuffer();   // while the first E is sent
                 lock (events)
                 {
+                    cw.Add("T");
+                    Assert.True(Monitor.Wait(events, 5000));
                     cw.Add("EE");
                     cw.Paused = true;
                     Thread.Sleep(700);
@@ -209,7 +221,7 @@ namespace LOGic.Tests
                     cw.Add("T");
                     Assert.True(Monitor.Wait(events, 5000));
                 }
-                Assert.Equal(6, File.ReadAllLines(trace).Count(l => l.EndsWith("COM43 DTR 1")));
+                Assert.Equal(8, File.ReadAllLines(trace).Count(l => l.EndsWith("COM43 DTR 1")));
                 cw.Dispose();
             }
         }
