@@ -175,7 +175,7 @@ namespace LANNONOR.LOGic
                     watchDog.Priority = ThreadPriority.Highest;
                     watchDog.Start();
                 }
-                else
+                else if (watchDog != null)
                     watchDog.Abort();
             }
         }
@@ -493,7 +493,7 @@ namespace LANNONOR.LOGic
                                 // After makeNumber, an "S" prefix would already be gone. The
                                 // Substring branch only applies if the first character is not a
                                 // digit.
-                                double newWPM = Convert.ToDouble(char.IsDigit(command, 0) ? command : command.Substring(1));
+                                double newWPM = Convert.ToDouble(char.IsDigit(command, 0) ? command : command.Substring(1), System.Globalization.CultureInfo.InvariantCulture);
 
                                 if (bPercent) newWPM = Math.Round((Elements.WPM * (newWPM / 100)), 0);
                                 // The result is clamped to 5 through 99 WPM, whether the value was
@@ -522,7 +522,7 @@ namespace LANNONOR.LOGic
                         double delay = 5;
                         if (command.Length > 0)
                         {
-                            delay = Convert.ToDouble(makeNumber(command));
+                            delay = Convert.ToDouble(makeNumber(command), System.Globalization.CultureInfo.InvariantCulture);
                         }
                         long ClicksPerSecond, startClicks, endClicks;
                         QueryPerformanceFrequency(out ClicksPerSecond);

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Threading;
@@ -133,6 +134,14 @@ namespace LOGic.Tests
                     // 'AR: one character; | adds half a dit; [W0,5] waits half a second
                     Near(new[] { 240, 120, 40, 40, 40, 40, 640, 240, 500 + 120 + 720 + 720, 120 + 720, 72.7 }, gaps);
                 });
+            // A decimal point reads the same in a culture whose decimal separator is a comma.
+            CultureInfo.DefaultThreadCurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                using (new Pty(42))
+                    Keyed("COM42", 20, "[22.5]E", (events, marks, gaps) => Assert.Equal(new[] { "start", "22,5", "finish" }, events));
+            }
+            finally { CultureInfo.DefaultThreadCurrentCulture = null; }
         }
 
         [Fact]
@@ -186,6 +195,7 @@ namespace LOGic.Tests
             {
                 var events = new List<string>();
                 CWKeyboard cw = Keyer("COM43", events);
+                cw.Tune = false;
                 cw.WPM = 10;
                 lock (events)
                 {
