@@ -132,8 +132,11 @@ namespace LANNONOR.LOGic
             get { return _paused; }
             set
             {
-                if (_running)
+                if (_running && _paused != value)
                 {
+                    // A paused sender returns after its current character; it is waited for, so
+                    // only one sender resumes.
+                    if (!value) t.Join();
                     _paused = value;
 
                     if (!_paused)
@@ -172,7 +175,7 @@ namespace LANNONOR.LOGic
                     watchDog.Priority = ThreadPriority.Highest;
                     watchDog.Start();
                 }
-                else
+                else if (watchDog != null)
                     watchDog.Abort();
             }
         }
@@ -191,12 +194,18 @@ namespace LANNONOR.LOGic
         }
 
         /// <summary>
-        /// Appends raw bytes at inPtr and starts sending if idle. Characters are cast to a byte, so
-        /// anything above 0xFF loses its high bits.
+        /// Appends raw bytes at inPtr and starts sending if idle; an idle buffer whose text is all
+        /// sent starts over at its beginning. Characters are cast to a byte, so anything above 0xFF
+        /// loses its high bits.
         /// </summary>
         public void Add(string s)
         {
             char[] chars = s.ToCharArray();
+            if (!_running && outPtr > inPtr)
+            {
+                inPtr = -1;
+                outPtr = 0;
+            }
             for (int i = 0; i < s.Length; i++)
                 kbdBuffer[++inPtr] = (Byte)chars[i];
 
@@ -205,7 +214,7 @@ namespace LANNONOR.LOGic
         public Boolean Backspace()
         {
             // Only characters not yet taken by the sender can be removed.
-            if (outPtr == inPtr || inPtr == -1) return false;
+            if (outPtr >= inPtr || inPtr == -1) return false;
             inPtr--;
             return true;
         }
@@ -235,8 +244,13 @@ namespace LANNONOR.LOGic
             if (!String.IsNullOrEmpty(keyPortName) && keyLine != SerialLines.none)
             {
                 keyPooledPort = new Pool();
-                keyPooledPort.Setup(keyPortName, 0, 0, "Keyer (" + keyLine.ToString() + ")",
-                    keyLine == SerialLines.DTR, keyLine == SerialLines.RTS, true, false);
+                if (!keyPooledPort.Setup(keyPortName, 0, 0, "Keyer (" + keyLine.ToString() + ")",
+                    keyLine == SerialLines.DTR, keyLine == SerialLines.RTS, true, false))
+                {
+                    _setupErrorMessage = keyPooledPort.ErrorMsg;
+                    keyPooledPort = null;
+                    return false;
+                }
                 keyComPort = keyPooledPort.Library.Port;
                 keyIO.ComPort = keyComPort;
                 if (keyLine == SerialLines.DTR)
@@ -260,6 +274,7 @@ namespace LANNONOR.LOGic
                     pttLine == SerialLines.DTR, pttLine == SerialLines.RTS, false, false))
                 {
                     _setupErrorMessage = pttPooledPort.ErrorMsg;
+                    pttPooledPort = null;
                     return false;
                 }
                 pttComPort = pttPooledPort.Library.Port;
@@ -298,6 +313,8 @@ namespace LANNONOR.LOGic
                 {
                     CurrentProcess.PriorityClass = ProcessPriorityClass.AboveNormal;
                 }
+                // Set before the sender runs, so an Add meanwhile starts no second sender.
+                _running = true;
                 t = new Thread(new ThreadStart(cwkbd));
                 t.Priority = ThreadPriority.Highest;
                 t.Start();
@@ -306,13 +323,20 @@ namespace LANNONOR.LOGic
         }
         /// <summary>
         /// Resets both pointers so the sender's loop condition fails. It then waits for that
-        /// thread, unless it is called from the sender itself.
+        /// thread, unless it is called from the sender itself. A paused run ends here: PTT drops
+        /// and the next Add starts a sender.
         /// </summary>
         public void clearBuffer()
         {
             inPtr = -1;
             outPtr = 0;
             if (t != null && t != Thread.CurrentThread) t.Join();
+            if (_paused)
+            {
+                if (pttPooledPort != null) ptt(false);
+                _running = false;
+                _paused = false;
+            }
         }
         private void delay_callback(long clicks)
         {
@@ -369,9 +393,18 @@ namespace LANNONOR.LOGic
         }
         private void cwkbd()
         {
-            // Returns when the buffer is empty or fully consumed. In that case _running stays
-            // false and OnFinish does not fire.
-            if (outPtr > inPtr || inPtr == -1) return; //there is nothing in the buffer
+            // Returns when the buffer is empty or fully consumed, without OnFinish. What Start or a
+            // resume raised (PTT, priority, _running) is dropped again.
+            if (outPtr > inPtr || inPtr == -1) //there is nothing in the buffer
+            {
+                using (Process CurrentProcess = Process.GetCurrentProcess())
+                {
+                    CurrentProcess.PriorityClass = ProcessPriorityClass.Normal;
+                }
+                if (pttPooledPort != null) ptt(false);
+                _running = false;
+                return;
+            }
 
             _running = true;
             // Leading spaces and CRs are dropped before the first character, so sending does not
@@ -460,7 +493,7 @@ namespace LANNONOR.LOGic
                                 // After makeNumber, an "S" prefix would already be gone. The
                                 // Substring branch only applies if the first character is not a
                                 // digit.
-                                double newWPM = Convert.ToDouble(char.IsDigit(command, 0) ? command : command.Substring(1));
+                                double newWPM = Convert.ToDouble(char.IsDigit(command, 0) ? command : command.Substring(1), System.Globalization.CultureInfo.InvariantCulture);
 
                                 if (bPercent) newWPM = Math.Round((Elements.WPM * (newWPM / 100)), 0);
                                 // The result is clamped to 5 through 99 WPM, whether the value was
@@ -489,7 +522,7 @@ namespace LANNONOR.LOGic
                         double delay = 5;
                         if (command.Length > 0)
                         {
-                            delay = Convert.ToDouble(makeNumber(command));
+                            delay = Convert.ToDouble(makeNumber(command), System.Globalization.CultureInfo.InvariantCulture);
                         }
                         long ClicksPerSecond, startClicks, endClicks;
                         QueryPerformanceFrequency(out ClicksPerSecond);

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Threading;
@@ -133,6 +134,58 @@ namespace LOGic.Tests
                     // 'AR: one character; | adds half a dit; [W0,5] waits half a second
                     Near(new[] { 240, 120, 40, 40, 40, 40, 640, 240, 500 + 120 + 720 + 720, 120 + 720, 72.7 }, gaps);
                 });
+            // A decimal point reads the same in a culture whose decimal separator is a comma.
+            CultureInfo.DefaultThreadCurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                using (new Pty(42))
+                    Keyed("COM42", 20, "[22.5]E", (events, marks, gaps) => Assert.Equal(new[] { "start", "22,5", "finish" }, events));
+            }
+            finally { CultureInfo.DefaultThreadCurrentCulture = null; }
+        }
+
+        [Fact]
+        public void SetupFailures()
+        {
+            using (new Pty(44))
+            {
+                var events = new List<string>();
+                var cw = new CWKeyboard();
+                cw.OnFinish += () => { lock (events) { events.Add("finish"); Monitor.PulseAll(events); } };
+                Assert.False(cw.Setup("COM77", SerialLines.DTR, "", SerialLines.none));
+                Assert.StartsWith("Error opening COM77", cw.SetupErrorMessage);
+                Assert.False(cw.Setup("COM44", SerialLines.DTR, "COM78", SerialLines.RTS));
+                Assert.Equal("", cw.pttPort);
+                lock (events)
+                {
+                    cw.Add("E");
+                    Assert.True(Monitor.Wait(events, 5000));
+                }
+                cw.Dispose();
+                Assert.Single(File.ReadAllLines(trace), l => l.EndsWith("COM44 DTR 1"));
+            }
+        }
+
+        [Fact]
+        public void AddAfterTheTextIsSent()
+        {
+            using (new Pty(45))
+            {
+                var events = new List<string>();
+                CWKeyboard cw = Keyer("COM45", events);
+                lock (events)
+                    for (int i = 0; i < 2; i++)   // more than the buffer holds in all
+                    {
+                        cw.Add(new string(' ', 6000));
+                        Assert.True(Monitor.Wait(events, 5000));
+                    }
+                Assert.False(cw.Backspace());
+                cw.Add("");
+                Thread.Sleep(300);
+                Assert.False(cw.Running);
+                Assert.EndsWith("COM45 RTS 0", File.ReadAllLines(trace).Last(l => l.Contains("COM45 RTS")));
+                cw.Dispose();
+            }
         }
 
         [Fact]
@@ -142,12 +195,14 @@ namespace LOGic.Tests
             {
                 var events = new List<string>();
                 CWKeyboard cw = Keyer("COM43", events);
+                cw.Tune = false;
                 cw.WPM = 10;
                 lock (events)
                 {
                     cw.Add("EEEE");
                     Assert.True(cw.Backspace());
                     while (!cw.Running) Thread.Sleep(10);
+                    cw.Paused = false;   // not paused: starts no second sender
                     cw.Paused = true;
                     Thread.Sleep(1500);
                     Assert.True(cw.Running);
@@ -162,6 +217,21 @@ namespace LOGic.Tests
                 cw.Tune = false;
                 Assert.EndsWith("COM43 DTR 0", File.ReadAllLines(trace).Last(l => l.Contains("COM43 DTR")));
                 Assert.EndsWith("COM43 RTS 0", File.ReadAllLines(trace).Last(l => l.Contains("COM43 RTS")));
+                cw.Add("EE");
+                Thread.Sleep(100);
+                cw.clearBuffer();   // while the first E is sent
+                lock (events)
+                {
+                    cw.Add("T");
+                    Assert.True(Monitor.Wait(events, 5000));
+                    cw.Add("EE");
+                    cw.Paused = true;
+                    Thread.Sleep(700);
+                    cw.clearBuffer();   // ends the paused run: the next Add sends
+                    cw.Add("T");
+                    Assert.True(Monitor.Wait(events, 5000));
+                }
+                Assert.Equal(8, File.ReadAllLines(trace).Count(l => l.EndsWith("COM43 DTR 1")));
                 cw.Dispose();
             }
         }
