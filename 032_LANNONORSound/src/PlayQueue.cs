@@ -778,10 +778,11 @@ namespace LANNONOR.Sound
             {
                 if (OnStopPlaying != null) // notify the outside world
                     OnStopPlaying();
+                // Resets all state so the next add starts a fresh queue on buffer A; a clip added
+                // from OnQueueDone starts it.
+                Dump();
                 if (OnQueueDone != null)
                     OnQueueDone();
-                // Resets all state so the next add starts a fresh queue on buffer A.
-                Dump();
             }
         }
         private void CreateWaitForEndThreadB()
@@ -856,9 +857,9 @@ namespace LANNONOR.Sound
             {
                 if (OnStopPlaying != null) // notify the outside world
                     OnStopPlaying();
+                Dump();
                 if (OnQueueDone != null)
                     OnQueueDone();
-                Dump();
             }
         }
         #endregion

@@ -140,6 +140,21 @@ namespace LOGic.Tests
         }
 
         [Fact]
+        public void AClipAddedWhenTheQueueIsDoneStartsTheNextQueue()
+        {
+            string clip = ClipFile(0.5, 200);
+            int n = 0;
+            using (var q = Open())
+            {
+                q.OnQueueDone += () => { if (++n == 1) q.AddFile(clip); };
+                q.AddFile(clip);
+                Assert.True(SpinWait.SpinUntil(() => n == 2, 5000));
+                var r = Runs();
+                Assert.InRange(r.Sum(x => x[1] - x[0]), 0.39, 0.41);
+            }
+        }
+
+        [Fact]
         public void DumpWhileAClipPlaysLeavesTheEndThreadAlive()
         {
             string clip = ClipFile(0.3, 300);
