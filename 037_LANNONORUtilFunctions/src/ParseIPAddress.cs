@@ -18,7 +18,8 @@ namespace LANNONOR.UtilFunctions.IP
             Port = null;
             IPAddress = null;
             IPAddress address;
-            if (IPAddress.TryParse(host, out address))
+            // TryParse reads "[::1]:7300" as an address too, dropping the port, so that form is split below.
+            if (!host.Contains("]:") && IPAddress.TryParse(host, out address))
             {
                 IPAddress = address;
                 return;

@@ -11,6 +11,7 @@ namespace LOGic.Tests
         [InlineData("cluster.example:7300", "cluster.example", 7300, false)]
         [InlineData("127.0.0.1:7373", "127.0.0.1", 7373, true)]
         [InlineData("127.0.0.1", "127.0.0.1", null, true)]
+        [InlineData("[::1]:7373", "[::1]", 7373, true)]
         public void ParseIPAddressSplitsHostAndPort(string text, string host, int? port, bool isAddress)
         {
             var p = new ParseIPAddress();
