@@ -69,7 +69,7 @@ namespace LANNONOR.LOGic.Userfields
                         LOGicFieldsTable.Clear();
                         // The rows are materialised first, and the filter on calculated fields and
                         // the user flag is then applied in memory.
-                        var y = logContext.Logfields.AsNoTracking().
+                        var fields = logContext.Logfields.AsNoTracking().
                                    ToList().Where(x => string.IsNullOrWhiteSpace(x.Calcfldex) && x.User).
                                      Select(x => new
                                      {
@@ -83,7 +83,7 @@ namespace LANNONOR.LOGic.Userfields
                                          DXCCState = x.DXCCState
                                      });
 
-                        foreach (var record in y)
+                        foreach (var record in fields)
                         {
                             // Each field name may appear only once among the user-defined,
                             // non-calculated fields. Otherwise the definitions become ambiguous
