@@ -10,10 +10,10 @@ namespace ReadXMLfromFile
     {
         static void Main(string[] args)
         {
-            ImportIOTA mos = new ImportIOTA();
+            ImportIOTA importIota = new ImportIOTA();
             // The input is read fully before the output file is written; Encoding.ASCII replaces
             // any non-ASCII character with '?'.
-            File.WriteAllText("D:\\VSProjects\\LANNONOR\\LOGic\\ImportIotaXML\\flatlist.xml",mos.Import(
+            File.WriteAllText("D:\\VSProjects\\LANNONOR\\LOGic\\ImportIotaXML\\flatlist.xml",importIota.Import(
             File.ReadAllText("D:\\VSProjects\\LANNONOR\\LOGic\\ImportIotaXML\\fulllist.xml")),Encoding.ASCII);
             // Holds the console window open until a key is pressed.
             Console.WriteLine("Press a key...");
