@@ -32,7 +32,7 @@ namespace LANNONOR.UtilFunctions.COM.System.Windows.Forms
 
         public bool TitleBarIsInScreen(ref dynamic _vfp)
         {
-            var handle = new global::System.Drawing.Rectangle
+            var window = new global::System.Drawing.Rectangle
             {
                 X = _vfp.left,
                 Y = _vfp.top,
@@ -46,10 +46,10 @@ namespace LANNONOR.UtilFunctions.COM.System.Windows.Forms
                 var WorkingArea = screen.WorkingArea;
                 // Needs the top edge no more than 10 above the area and at least 30 above its
                 // bottom, and at least 30 pixels of width overlapping horizontally.
-                if (handle.Top + 10 >= WorkingArea.Y &&
-                    handle.Top <= WorkingArea.Y + WorkingArea.Height - 30 &&
-                    handle.Left <= WorkingArea.X + WorkingArea.Width - 30 &&
-                    handle.Left >= WorkingArea.X - handle.Width + 30)
+                if (window.Top + 10 >= WorkingArea.Y &&
+                    window.Top <= WorkingArea.Y + WorkingArea.Height - 30 &&
+                    window.Left <= WorkingArea.X + WorkingArea.Width - 30 &&
+                    window.Left >= WorkingArea.X - window.Width + 30)
                 {
                     return true;
                 }
