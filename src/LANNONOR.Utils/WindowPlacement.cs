@@ -124,9 +124,9 @@ namespace LANNONOR.Utils
         /// calls with an IntPtr and a ref argument resolve here.
         /// </summary>
         [DllImport("user32.dll", SetLastError = true)]
-        static extern bool GetWindowPlacement(IntPtr hDc, ref Win32WindowPlacement placementInfo);
+        static extern bool GetWindowPlacement(IntPtr hWnd, ref Win32WindowPlacement placementInfo);
         [DllImport("user32.dll", SetLastError = true)]
-        static extern bool GetClientRect(IntPtr hDc, out Win32Rect rect);
+        static extern bool GetClientRect(IntPtr hWnd, out Win32Rect rect);
         #endregion
 
         #region Methods and fields go here
