@@ -200,7 +200,7 @@ namespace BradeRia
             this.panel1.BackColor = this._color;
             // The slider must follow the reset color's alpha, or the next scroll would bring back
             // the old alpha.
-            this.trackBar1.Value = (int)ResetColor.Value.A;
+            this.trackBar1.Value = ResetColor.Value.A;
             this.panel1.Invalidate();
             this.OnValueChanged(this, new EventArgs());
             this.OnResetClicked(sender, e);
