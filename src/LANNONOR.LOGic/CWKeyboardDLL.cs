@@ -422,12 +422,12 @@ namespace LANNONOR.LOGic
 
                 if (x == 0x27) //ASCII value for apostrophe
                 {
-                    bool slashBad = false;
+                    bool pairMissing = false;
                     // The pair after an apostrophe may not be typed yet. This waits up to two
                     // seconds of counter time for it, and sends a word space if it never arrives.
                     if (outPtr + 2 > inPtr)
                     {
-                        slashBad = true;
+                        pairMissing = true;
                         long ClicksPerSecond, startClicks, endClicks;
                         QueryPerformanceFrequency(out ClicksPerSecond);
                         QueryPerformanceCounter(out startClicks);
@@ -437,7 +437,7 @@ namespace LANNONOR.LOGic
                         {
                             if (outPtr + 2 <= inPtr)
                             {
-                                slashBad = false;
+                                pairMissing = false;
                                 break;
                             }
                             Thread.Sleep(0);
@@ -445,7 +445,7 @@ namespace LANNONOR.LOGic
                         } while (endClicks < finalClicks && endClicks > startClicks);
                     }
 
-                    if (slashBad)
+                    if (pairMissing)
                         element = " ";
                     else
                     {
@@ -598,9 +598,9 @@ namespace LANNONOR.LOGic
             }
 
 
-            using (Process CurrentProcess2 = Process.GetCurrentProcess())
+            using (Process CurrentProcess = Process.GetCurrentProcess())
             {
-                CurrentProcess2.PriorityClass = ProcessPriorityClass.Normal;
+                CurrentProcess.PriorityClass = ProcessPriorityClass.Normal;
             }
             if (pttPooledPort != null) ptt(false);
             _running = false;
