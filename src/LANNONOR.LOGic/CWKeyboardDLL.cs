@@ -528,7 +528,7 @@ namespace LANNONOR.LOGic
                         QueryPerformanceFrequency(out ClicksPerSecond);
                         QueryPerformanceCounter(out startClicks);
 
-                        long endWaitClicks = (startClicks + (long)((Convert.ToDouble(ClicksPerSecond) * delay)));
+                        long endWaitClicks = startClicks + (long)(ClicksPerSecond * delay);
                         do
                         {
                             Thread.Sleep(0);
