@@ -688,7 +688,7 @@ namespace LANNONOR.LOGic
     }
     public class SerialLineEnum
     {
-        public int NONE = 0;
+        public int NONE = (int)LANNONOR.ComPort.SerialLines.none;
         public int DTR = (int)LANNONOR.ComPort.SerialLines.DTR;
         public int RTS = (int)LANNONOR.ComPort.SerialLines.RTS; 
     }
