@@ -41,18 +41,18 @@ namespace LANNONOR.LOGic
                 group.AppendChild(value);
 
                 XmlElement descr = destdoc.CreateElement("Descr");
-                string myStatus = node["grpComment"] == null ? "" : " (" + node["grpComment"].InnerText.Trim().ToUpper()+")";
-                string myInternalName = node["prefixes"].InnerText.ToUpper();
-                if (myInternalName == "VARIOUS") {
-                    myInternalName = "VARIOUS PREFIXES";
+                string myComment = node["grpComment"] == null ? "" : " (" + node["grpComment"].InnerText.Trim().ToUpper()+")";
+                string myPrefix = node["prefixes"].InnerText.ToUpper();
+                if (myPrefix == "VARIOUS") {
+                    myPrefix = "VARIOUS PREFIXES";
                 }
                 // Only the first prefix before a semicolon is kept, e.g. "VE1;VY2" gives "VE1".
-                if (myInternalName.IndexOf(";") >= 0)
+                if (myPrefix.IndexOf(";") >= 0)
                 {
-                    myInternalName = myInternalName.Substring(0, myInternalName.IndexOf(";"));
+                    myPrefix = myPrefix.Substring(0, myPrefix.IndexOf(";"));
                 }
                 // Parts are joined by single spaces, so an empty comment leaves a trailing space.
-                descr.InnerText = node["grpName"].InnerText.ToUpper() + " " + myInternalName + " " + myStatus.ToUpper();
+                descr.InnerText = node["grpName"].InnerText.ToUpper() + " " + myPrefix + " " + myComment.ToUpper();
                 group.AppendChild(descr);
 
                 XmlElement comment = destdoc.CreateElement("Comment");
@@ -89,9 +89,9 @@ namespace LANNONOR.LOGic
         /// Joins island texts with ", " and upper-cases the result, e.g. "a" and "b" give "A, B".
         /// No islands give "".
         /// </summary>
-        private static string GetIslands(XmlElement E) {
+        private static string GetIslands(XmlElement islandList) {
             string myIslands="";
-            System.Xml.XmlNodeList Islands= E.GetElementsByTagName("island");
+            System.Xml.XmlNodeList Islands= islandList.GetElementsByTagName("island");
             if (Islands != null)
             {
                 foreach (XmlElement island in Islands){
