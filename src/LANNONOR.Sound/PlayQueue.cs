@@ -366,8 +366,7 @@ namespace LANNONOR.Sound
             {
                 // An empty id becomes Guid.Empty, the id LoadPlayDevices lists as the default
                 // sound device.
-                Guid g = System.Guid.Empty;
-                DeviceGUID = g.ToString();
+                DeviceGUID = System.Guid.Empty.ToString();
             }
             _Handle = Handle;
             return this.soundManager.Open((IntPtr)Handle, new System.Guid(DeviceGUID));
