@@ -465,7 +465,7 @@ namespace LANNONOR.Sound
                                 secondaryA.Write(waveData, 0, LockFlags.None);
                                 byteLengthA = (Int32)waveStream.Length;
                                 // The notification point is the last byte of the clip.
-                                NotificationPositionArrayA[0].Offset = (Int32)waveStream.Length - 1; ;
+                                NotificationPositionArrayA[0].Offset = (Int32)waveStream.Length - 1;
                                 secondaryA.SetNotificationPositions(NotificationPositionArrayA);
                             }
                             finally
@@ -513,7 +513,7 @@ namespace LANNONOR.Sound
                                 }
                                 secondaryB.Write(waveData, 0, LockFlags.None);
                                 byteLengthB = (Int32)waveStream.Length;
-                                NotificationPositionArrayB[0].Offset = (Int32)waveStream.Length - 1; ;
+                                NotificationPositionArrayB[0].Offset = (Int32)waveStream.Length - 1;
                                 secondaryB.SetNotificationPositions(NotificationPositionArrayB);
                             }
                             finally
