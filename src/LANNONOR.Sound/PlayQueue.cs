@@ -82,7 +82,7 @@ namespace LANNONOR.Sound
             BitsPerSample = 16;
             // 16 bits in one channel gives ceil(16/8)*1 = 2 bytes per sample frame, so
             // BytesPerSecond starts at 1024*2 = 2048.
-            Alignment = Convert.ToUInt16(Math.Ceiling((double)(BitsPerSample / 8d)) * Channels);
+            Alignment = Convert.ToUInt16(Math.Ceiling(BitsPerSample / 8d) * Channels);
             _SamplesPerSecond = 1024;
             BytesPerSecond = _SamplesPerSecond * Alignment;
             DataCue = "data".ToCharArray();
@@ -603,7 +603,7 @@ namespace LANNONOR.Sound
             // Header plus zero bytes at 2 bytes per sample, which is silence for 16-bit PCM. With
             // the default 1024 samples per second, 1000 ms and Spacing 200 give 1024*0.8*2 = 1638
             // data bytes, 1682 bytes in all.
-            byte[] wav = new byte[Marshal.SizeOf(myWavHeader) + (Int32)((double)myWavHeader.SamplesPerSecond * ((double)durationMS / 1000.0) * 2)];
+            byte[] wav = new byte[Marshal.SizeOf(myWavHeader) + (Int32)(myWavHeader.SamplesPerSecond * (durationMS / 1000.0) * 2)];
             // Setting FileLength also sets DurationInBytes to the length minus the 44-byte header,
             // 1638 in the example above.
             myWavHeader.FileLength = (uint)wav.Length;
