@@ -46,7 +46,7 @@ namespace LANNONOR.LOGic.Sound {
         private delegate void setPTTDelegate(bool key);
         private SerialLineEnum _line = new SerialLineEnum();
 
-        private PttEventRelay oEv;
+        private PttEventRelay pttRelay;
         private Pool pttPooledPort;
         private IPort pttComPort;
         private setPTTDelegate pttdelegate;
@@ -54,15 +54,15 @@ namespace LANNONOR.LOGic.Sound {
         private bool _PTT = false;
 
         public PlayQueue() {
-            oEv = new PttEventRelay();
-            oEv.caller = this;
+            pttRelay = new PttEventRelay();
+            pttRelay.caller = this;
         }
 
         public void Setup(string pttPortName, SerialLines pttLine) {
             // Unhook the relays first so a play event arriving mid-setup cannot key a port that is
             // being torn down; removing a handler that was never added is harmless.
-            this.OnStartPlaying -= oEv.OnStartPlaying;
-            this.OnStopPlaying  -= oEv.OnStopPlaying;
+            this.OnStartPlaying -= pttRelay.OnStartPlaying;
+            this.OnStopPlaying  -= pttRelay.OnStopPlaying;
 
             // Release the line on the old port before it is disposed, otherwise the transmitter
             // could stay keyed.
@@ -100,14 +100,14 @@ namespace LANNONOR.LOGic.Sound {
 
                 // The relays are attached only after the delegate exists, so OnStartPlaying always
                 // has a line to key.
-                this.OnStartPlaying += oEv.OnStartPlaying;
-                this.OnStopPlaying += oEv.OnStopPlaying;
+                this.OnStartPlaying += pttRelay.OnStartPlaying;
+                this.OnStopPlaying += pttRelay.OnStopPlaying;
             }
         }
 
         public void Dispose() {
-            this.OnStartPlaying -= oEv.OnStartPlaying;
-            this.OnStopPlaying -= oEv.OnStopPlaying;
+            this.OnStartPlaying -= pttRelay.OnStartPlaying;
+            this.OnStopPlaying -= pttRelay.OnStopPlaying;
 
             // Release the line before the port is disposed so shutting down never leaves the
             // transmitter keyed.
