@@ -82,7 +82,7 @@ namespace LANNONOR.Sound
             BitsPerSample = 16;
             // 16 bits in one channel gives ceil(16/8)*1 = 2 bytes per sample frame, so
             // BytesPerSecond starts at 1024*2 = 2048.
-            Alignment = Convert.ToUInt16(Math.Ceiling((double)(BitsPerSample / 8d)) * Channels);
+            Alignment = Convert.ToUInt16(Math.Ceiling(BitsPerSample / 8d) * Channels);
             _SamplesPerSecond = 1024;
             BytesPerSecond = _SamplesPerSecond * Alignment;
             DataCue = "data".ToCharArray();
@@ -366,8 +366,7 @@ namespace LANNONOR.Sound
             {
                 // An empty id becomes Guid.Empty, the id LoadPlayDevices lists as the default
                 // sound device.
-                Guid g = System.Guid.Empty;
-                DeviceGUID = g.ToString();
+                DeviceGUID = System.Guid.Empty.ToString();
             }
             _Handle = Handle;
             return this.soundManager.Open((IntPtr)Handle, new System.Guid(DeviceGUID));
@@ -466,7 +465,7 @@ namespace LANNONOR.Sound
                                 secondaryA.Write(waveData, 0, LockFlags.None);
                                 byteLengthA = (Int32)waveStream.Length;
                                 // The notification point is the last byte of the clip.
-                                NotificationPositionArrayA[0].Offset = (Int32)waveStream.Length - 1; ;
+                                NotificationPositionArrayA[0].Offset = (Int32)waveStream.Length - 1;
                                 secondaryA.SetNotificationPositions(NotificationPositionArrayA);
                             }
                             finally
@@ -514,7 +513,7 @@ namespace LANNONOR.Sound
                                 }
                                 secondaryB.Write(waveData, 0, LockFlags.None);
                                 byteLengthB = (Int32)waveStream.Length;
-                                NotificationPositionArrayB[0].Offset = (Int32)waveStream.Length - 1; ;
+                                NotificationPositionArrayB[0].Offset = (Int32)waveStream.Length - 1;
                                 secondaryB.SetNotificationPositions(NotificationPositionArrayB);
                             }
                             finally
@@ -604,7 +603,7 @@ namespace LANNONOR.Sound
             // Header plus zero bytes at 2 bytes per sample, which is silence for 16-bit PCM. With
             // the default 1024 samples per second, 1000 ms and Spacing 200 give 1024*0.8*2 = 1638
             // data bytes, 1682 bytes in all.
-            byte[] wav = new byte[Marshal.SizeOf(myWavHeader) + (Int32)((double)myWavHeader.SamplesPerSecond * ((double)durationMS / 1000.0) * 2)];
+            byte[] wav = new byte[Marshal.SizeOf(myWavHeader) + (Int32)(myWavHeader.SamplesPerSecond * (durationMS / 1000.0) * 2)];
             // Setting FileLength also sets DurationInBytes to the length minus the 44-byte header,
             // 1638 in the example above.
             myWavHeader.FileLength = (uint)wav.Length;
