@@ -326,7 +326,7 @@ Private Sub UserControl_LostFocus(ByVal sender As Object, ByVal e As System.Even
     ''' <summary>
     ''' Pitch has no derived values, so only the generator frequency is updated.
     ''' </summary>
-    Private Sub TrackBarSpinner1_ValueChanged(ByVal sender As LANNONORWindowsControls.TrackBarSpinner, ByVal value As Decimal) Handles spnPitch.ValueChanged
+    Private Sub spnPitch_ValueChanged(ByVal sender As LANNONORWindowsControls.TrackBarSpinner, ByVal value As Decimal) Handles spnPitch.ValueChanged
         If Not _MorseObj Is Nothing Then _MorseObj.Frequency = value
 
     End Sub
