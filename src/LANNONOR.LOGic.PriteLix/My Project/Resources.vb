@@ -4,7 +4,7 @@ Namespace My.Resources
     Friend Module Resources
 
         ''' <summary>
-        ''' A DB9 serial connector (a plain placeholder): the picture on the button that shows the
+        ''' A DB9 serial connector: the picture on the button that shows the
         ''' com port status.
         ''' </summary>
         Friend ReadOnly Property db9_50() As System.Drawing.Bitmap
