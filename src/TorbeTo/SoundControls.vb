@@ -109,7 +109,7 @@ Partial Public Class SoundControls
 #End Region
 
 
-    Private r As IntPtr
+    Private deviceNotificationHandle As IntPtr
 
     Public oev As New EV
 
@@ -314,14 +314,14 @@ Partial Public Class SoundControls
 
     ''' <summary>
     ''' The host calls this after setting configFileName and ConfigSection, because loadSetup reads
-    ''' them. Me.Handle is needed for device notifications, and r keeps the registration so Dispose
+    ''' them. Me.Handle is needed for device notifications, and deviceNotificationHandle keeps the registration so Dispose
     ''' can release it.
     ''' </summary>
     Public Sub init()
         If _More Then
             chkMoreLess.Visible = False
         End If
-        r = RegisterHidNotification()
+        deviceNotificationHandle = RegisterHidNotification()
         btnCenter.Text = " "
         oev.oControl = Me
         loadSetup()
@@ -446,7 +446,7 @@ Partial Public Class SoundControls
     ''' hold their values.
     ''' </summary>
     Private Overloads Sub Dispose()
-        UnregisterDeviceNotification(r)
+        UnregisterDeviceNotification(deviceNotificationHandle)
         If Not _LANNONORSoundObj Is Nothing Then
             RemoveHandler _LANNONORSoundObj.OnQueueStart, AddressOf oev.OnQueueStart
             RemoveHandler _LANNONORSoundObj.OnQueueDone, AddressOf oev.OnQueueDone
@@ -551,7 +551,7 @@ Partial Public Class SoundControls
         RegisterHidNotification = RegisterDeviceNotification(Me.Handle, pDevBroadcastDeviceInterface, 0) ' DEVICE_NOTIFY_WINDOW_HANDLE
 
         ' A zero handle means the registration failed. The control carries on without device
-        ' notifications, and r stays zero.
+        ' notifications, and deviceNotificationHandle stays zero.
         If RegisterHidNotification = IntPtr.Zero Then
             MessageBox.Show("SounControls RegisterDeviceNotification Error: " & GetLastError.ToString)
         End If
