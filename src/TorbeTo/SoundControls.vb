@@ -548,7 +548,7 @@ Partial Public Class SoundControls
         Marshal.StructureToPtr(DevBroadcastDeviceInterface, pDevBroadcastDeviceInterface, True)
 
         ' Register for the device events.
-        RegisterHidNotification = RegisterDeviceNotification(Me.Handle, pDevBroadcastDeviceInterface, 0) ' DEVICE_NOTIFY_WINDOW_HANDLE
+        RegisterHidNotification = RegisterDeviceNotification(Me.Handle, pDevBroadcastDeviceInterface, DEVICE_NOTIFY_WINDOW_HANDLE)
 
         ' A zero handle means the registration failed. The control carries on without device
         ' notifications, and deviceNotificationHandle stays zero.

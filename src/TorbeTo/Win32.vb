@@ -1,9 +1,9 @@
 Imports System.Runtime.InteropServices
 Public Class Win32
     ''' <summary>
-    ''' 537 is 0x0219; the wParam of this message carries the DBT_ codes below.
+    ''' The wParam of this message carries the DBT_ codes below.
     ''' </summary>
-    Public Const WM_DEVICECHANGE As Integer = 537
+    Public Const WM_DEVICECHANGE As Integer = &H219
     Public Const WM_CREATE As Integer = &H1
     Public Const WM_DESTROY As Integer = &H2
     Public Const WM_SETFOCUS As Integer = &H7
