@@ -1,6 +1,6 @@
 Namespace My.Resources
     ''' <summary>
-    ''' The control's images (plain placeholders), embedded from Resources\*.png.
+    ''' The control's images, embedded from Resources\*.png.
     ''' </summary>
     Friend Module SoundControlResource
         Private Function Image(ByVal name As String) As System.Drawing.Bitmap
