@@ -116,7 +116,7 @@ Public Class ManualToolTip
     Private Control As Control = Nothing
     Private controlParent As Object = Nothing
 
-    Private t As New System.Timers.Timer()
+    Private minDisplayTimer As New System.Timers.Timer()
     ''' <summary>
     ''' Keys are Control instances and values the tip text shown for each.
     ''' </summary>
@@ -131,10 +131,10 @@ Public Class ManualToolTip
         m_VisibleTime = 5000
         m_PopupOnDemand = False
 
-        t.Interval = _MinDisplayTime
-        t.Enabled = False
+        minDisplayTimer.Interval = _MinDisplayTime
+        minDisplayTimer.Enabled = False
 
-        AddHandler t.Elapsed, AddressOf t_elapsed
+        AddHandler minDisplayTimer.Elapsed, AddressOf minDisplayTimer_Elapsed
 
         ti = New TOOLINFO()
         ti.lFlags = TTF_TRANSPARENT Or TTF_SUBCLASS
@@ -185,7 +185,7 @@ Public Class ManualToolTip
             _MinDisplayTime = Value
             ' A Timers.Timer interval must be greater than zero. A zero or negative value is
             ' stored but leaves the previous interval, and it disables the minimum wait in Show.
-            If Value > 0 Then t.Interval = Value
+            If Value > 0 Then minDisplayTimer.Interval = Value
         End Set
     End Property
 
@@ -395,7 +395,7 @@ Public Property MaxWidth() As Integer
         ' With a positive minimum, mouse moves over the parent leave the tip open until the timer
         ' elapses. Clicks, moving the parent and closing the form still close it at once.
         If (_MinDisplayTime > 0) Then
-            t.Start()
+            minDisplayTimer.Start()
         End If
 
     End Sub
@@ -513,13 +513,13 @@ Public Property MaxWidth() As Integer
     Private Sub parent_mousemove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         ' Moves close the tip only once the timer has stopped. When MinDisplayTime is 0 or less,
         ' moves never close it.
-        If Not (t.Enabled) AndAlso _MinDisplayTime > 0 Then
+        If Not (minDisplayTimer.Enabled) AndAlso _MinDisplayTime > 0 Then
             Destroy()
         End If
     End Sub
 
     Public Sub DestroyIfMinDisplayTimeElapsed()
-        If Not (t.Enabled) AndAlso _MinDisplayTime > 0 Then
+        If Not (minDisplayTimer.Enabled) AndAlso _MinDisplayTime > 0 Then
             Destroy()
         End If
     End Sub
@@ -536,8 +536,8 @@ Public Property MaxWidth() As Integer
     ''' Stopping the timer sets Enabled to False, which is the only signal that the minimum display
     ''' time has passed.
     ''' </summary>
-    Private Sub t_elapsed(ByVal sender As System.Object, ByVal e As System.Timers.ElapsedEventArgs)
-        t.Stop()
+    Private Sub minDisplayTimer_Elapsed(ByVal sender As System.Object, ByVal e As System.Timers.ElapsedEventArgs)
+        minDisplayTimer.Stop()
     End Sub
 
     Public Function CanExtend(ByVal extendee As Object) As Boolean Implements System.ComponentModel.IExtenderProvider.CanExtend
