@@ -29,7 +29,7 @@ namespace LANNONOR.ComPort
 		/// </summary>
 		protected volatile int _rThreshold;
 		private const int readLoopTimeout = 2000;
-		private const int SioTimeout = -107;
+		private const int SioTimeout = wwsc_h.WSC_TIMEOUT;
 		private bool _timedOut;
 
 		private bool _log;
