@@ -21,8 +21,8 @@ namespace LANNONOR.ComPort
                 {
                     // Takes the text between "(" and the final character of the name. For example,
                     // "USB Serial (COM7)" gives "COM7".
-                    var portSearcher = DeviceManagerName.IndexOf("(COM");
-                    _portName = DeviceManagerName.Substring(portSearcher + 1, DeviceManagerName.Length - portSearcher - 2);
+                    var bracketIndex = DeviceManagerName.IndexOf("(COM");
+                    _portName = DeviceManagerName.Substring(bracketIndex + 1, DeviceManagerName.Length - bracketIndex - 2);
                 }
                 return _portName;
             } }
