@@ -249,7 +249,7 @@ namespace LANNONOR.ComPort
                     // WSC port indexes start at 0, so COM3 is index 2.
                     if (portinfo.PortNumber.HasValue)
                     {
-                        status = wwsc_h.SioReset(portinfo.PortNumber.Value-1, 1280, 1280);   // 1280 is 9 bit data, no parity, 1 stop bit                
+                        status = wwsc_h.SioReset(portinfo.PortNumber.Value-1, 1280, 1280);   // receive and transmit queues of 1280 bytes each
                         if (status >= 0) 
                         {
                             wwsc_h.SioDone(portinfo.PortNumber.Value-1);
