@@ -37,7 +37,7 @@ namespace LANNONOR.NewRecordWatcher
             {
                 FileInfo f = new FileInfo(_fileName);
                 // Start at the current end so records already in the file are never reported.
-                endPtr = (long)f.Length;
+                endPtr = f.Length;
             }
 
             m_Watcher = new Watcher(_fileName, OnChanged, OnRenamed);
@@ -57,7 +57,7 @@ namespace LANNONOR.NewRecordWatcher
                 }
 
                 FileInfo f = new FileInfo(_fileName);
-                long newEnd = (long)f.Length;
+                long newEnd = f.Length;
 
                 // A shorter file means truncation, so reset and reread from offset zero.
                 if (newEnd < endPtr)
@@ -159,7 +159,7 @@ namespace LANNONOR.NewRecordWatcher
             // continue to monitor the file.
 
             Thread th = new Thread(new ParameterizedThreadStart(SendInterruptData));
-            th.Start((object)rec);
+            th.Start(rec);
         }
 
         public void SendInterruptData(Object Data)
