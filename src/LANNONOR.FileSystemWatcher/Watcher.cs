@@ -6,8 +6,8 @@ namespace LANNONOR.FileSystemWatcher
 {
     public class Watcher : IDisposable
     {
-        private OnChangedDelegate OC;
-        private OnRenamedDelegate OR;
+        private OnChangedDelegate changedCallback;
+        private OnRenamedDelegate renamedCallback;
         private System.IO.FileSystemWatcher _Watcher;
         private bool disposed;
 
@@ -22,8 +22,8 @@ namespace LANNONOR.FileSystemWatcher
         public Watcher(string FileName, OnChangedDelegate OnChanged, OnRenamedDelegate OnRenamed = null)
         {
             this.FileName = FileName;
-            OC = OnChanged;
-            OR = OnRenamed;
+            changedCallback = OnChanged;
+            renamedCallback = OnRenamed;
             _Watcher = new System.IO.FileSystemWatcher();
         }
 
@@ -57,7 +57,7 @@ namespace LANNONOR.FileSystemWatcher
 
         private void OnChanged(object sender, FileSystemEventArgs e)
         {
-            OC?.Invoke(e);
+            changedCallback?.Invoke(e);
         }
 
         /// <summary>
@@ -65,7 +65,7 @@ namespace LANNONOR.FileSystemWatcher
         /// </summary>
         private void OnRenamed(object sender, RenamedEventArgs e)
         {
-            OR?.Invoke(e);
+            renamedCallback?.Invoke(e);
         }
 
         #region Implement IDisposable
