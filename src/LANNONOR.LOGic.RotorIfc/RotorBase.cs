@@ -331,7 +331,7 @@ namespace LANNONOR.LOGic.RotorIfc
             direction = _Read();
             // The event is raised only when the heading actually changes, so a still rotor sends
             // no events.
-            if (direction != null && ((double)direction) != Last_Set_Dir)
+            if (direction != null && direction != Last_Set_Dir)
             {
                 Last_Set_Dir = (double)direction;
                 _EventHandler.SendHeading(
