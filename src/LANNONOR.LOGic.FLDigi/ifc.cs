@@ -125,12 +125,8 @@ namespace LANNONOR.LOGic.FLDigi
 
     public interface MainProxy : IXmlRpcProxy
     {
-        /// <summary>
-        /// Named set_frequeny and takes a parameter called kHz, but _main.set_frequency passes a
-        /// value in Hz.
-        /// </summary>
         [XmlRpcMethod("main.set_frequency")]    // Set current frequency (Hz) and return new frequency
-        double set_frequeny(double kHz);
+        double set_frequeny(double Hz);
 
         [XmlRpcMethod("main.get_frequency")]    // Get current frequency (Hz)
         double get_frequency();
