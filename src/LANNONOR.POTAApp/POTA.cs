@@ -99,8 +99,7 @@ namespace LANNONOR.POTAApp
                 {
                     if (webResponse.StatusCode != HttpStatusCode.OK)
                     {
-                        HttpStatusCode jj = webResponse.StatusCode;
-                        StatusCode = jj.ToString();
+                        StatusCode = webResponse.StatusCode.ToString();
                         StatusMessage = webResponse.StatusDescription;
                         // A null return means failure, with StatusCode and StatusMessage
                         // describing it; an empty array means success with nothing new.
@@ -115,7 +114,7 @@ namespace LANNONOR.POTAApp
                 // An empty code marks an exception, such as a network or parse error, rather than
                 // an HTTP status.
                 StatusCode = "";
-                StatusMessage = (e.Message);
+                StatusMessage = e.Message;
                 return null;
             }
 
