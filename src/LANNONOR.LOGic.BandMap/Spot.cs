@@ -19,10 +19,10 @@ namespace LANNONOR.LOGic.BandMap
       if (_spotRec.time.Year < 2)
         _spotRec.time = DateTime.UtcNow;
       // IDs count up from 0 across all spots. Age reports 0 for ID 0.
-      spotID = _spotID++;
+      spotID = nextSpotID++;
     }
 
-    private static int _spotID = 0;
+    private static int nextSpotID = 0;
     public int spotID;
 
     private spotRec _spotRec;
@@ -45,21 +45,21 @@ namespace LANNONOR.LOGic.BandMap
     {
       get
       {
-        string fqys;
-        int iy;
-        int iz;
+        string freqText;
+        int length;
+        int last;
         // Formats to five decimals and trims trailing zeros. It then pads two spaces per trimmed
         // character plus four, so 14.02500 gives "14.025" and 8 spaces. A whole number keeps its
         // point: 14.00000 gives "14." and 14 spaces.
-        fqys = this._spotRec.Freq.ToString("0.00000");
-        iy = fqys.Length;
-        iz = iy - 1;
-        for (; (iz > -1); (iz)--)
+        freqText = this._spotRec.Freq.ToString("0.00000");
+        length = freqText.Length;
+        last = length - 1;
+        for (; (last > -1); (last)--)
         {
-          if ((!(fqys.Substring(iz, 1) == "0")))
+          if ((!(freqText.Substring(last, 1) == "0")))
             break;
         }
-        return fqys.Substring(0, (iz + 1)) + new string(' ', ((iy - iz) + 1) * 2);
+        return freqText.Substring(0, (last + 1)) + new string(' ', ((length - last) + 1) * 2);
         
       }
     }
