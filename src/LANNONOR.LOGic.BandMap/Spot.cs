@@ -54,12 +54,12 @@ namespace LANNONOR.LOGic.BandMap
         freqText = this._spotRec.Freq.ToString("0.00000");
         length = freqText.Length;
         last = length - 1;
-        for (; (last > -1); (last)--)
+        for (; last > -1; last--)
         {
-          if ((!(freqText.Substring(last, 1) == "0")))
+          if (freqText.Substring(last, 1) != "0")
             break;
         }
-        return freqText.Substring(0, (last + 1)) + new string(' ', ((length - last) + 1) * 2);
+        return freqText.Substring(0, last + 1) + new string(' ', (length - last + 1) * 2);
         
       }
     }
