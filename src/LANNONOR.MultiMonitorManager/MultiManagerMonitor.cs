@@ -99,8 +99,8 @@ namespace LANNONOR.MultiMonitorManager
 				return;
 			// Uses the monitor of the first window and moves the second window onto it. First
 			// throws when that window's monitor is no longer listed.
-			MONITORINFO hMonitor = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
-			MonitorHelper.ClipOrCenterWindowToMonitor((IntPtr)Window2hwnd, hMonitor, 1u);
+			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
+			MonitorHelper.ClipOrCenterWindowToMonitor((IntPtr)Window2hwnd, monitorInfo, 1u);
 		}
 		public void TopLeftWindowInMonitor(int Window1Hwnd, int Window2hwnd, int Offset = 0)
 		{
@@ -108,8 +108,8 @@ namespace LANNONOR.MultiMonitorManager
 			IMainWindowProcess w1 = mm.GetWindowInfo(Window1Hwnd);
 			if (w1 == null)
 				return;
-			MONITORINFO hMonitor = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
-			WindowHelper.SetWindowPos(new IntPtr(Window2hwnd), WindowZOrder.HWND_TOP, hMonitor.work.left + Offset, hMonitor.work.top + Offset, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
+			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
+			WindowHelper.SetWindowPos(new IntPtr(Window2hwnd), WindowZOrder.HWND_TOP, monitorInfo.work.left + Offset, monitorInfo.work.top + Offset, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
 		}
 		public void BottomRightWindowInMonitor(int Window1Hwnd, int Window2Hwnd, int Offset = 0)
 		{
@@ -118,10 +118,10 @@ namespace LANNONOR.MultiMonitorManager
 			IMainWindowProcess w2 = mm.GetWindowInfo(Window2Hwnd);
 			if (w1 == null || w2 == null)
 				return;
-			MONITORINFO hMonitor = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
+			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
 			// The offset keeps the window's bottom-right corner that many pixels in from the work
 			// area's bottom-right corner. The window's size is unchanged.
-			WindowHelper.SetWindowPos(new IntPtr(Window2Hwnd), WindowZOrder.HWND_TOP, (hMonitor.work.left + hMonitor.work.width) - w2.WindowRect.width - Offset, (hMonitor.work.top + hMonitor.work.height) - w2.WindowRect.height - Offset, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
+			WindowHelper.SetWindowPos(new IntPtr(Window2Hwnd), WindowZOrder.HWND_TOP, (monitorInfo.work.left + monitorInfo.work.width) - w2.WindowRect.width - Offset, (monitorInfo.work.top + monitorInfo.work.height) - w2.WindowRect.height - Offset, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
 		}
 		public void XYWindowInMonitor(int Window1Hwnd, int Window2hwnd, int Left, int Top)
 		{
@@ -129,9 +129,9 @@ namespace LANNONOR.MultiMonitorManager
 			IMainWindowProcess w1 = mm.GetWindowInfo(Window1Hwnd);
 			if (w1 == null)
 				return;
-			MONITORINFO hMonitor = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
+			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
 			// Left and Top are measured from the work-area corner, not from the virtual screen.
-			WindowHelper.SetWindowPos(new IntPtr(Window2hwnd), WindowZOrder.HWND_TOP, hMonitor.work.left + Left, hMonitor.work.top + Top, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
+			WindowHelper.SetWindowPos(new IntPtr(Window2hwnd), WindowZOrder.HWND_TOP, monitorInfo.work.left + Left, monitorInfo.work.top + Top, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
 		}
 		/// <summary>
 		///  Bottom title bar 25 height, all visible 175 width min, right 75 visible min.
@@ -144,10 +144,10 @@ namespace LANNONOR.MultiMonitorManager
 				return false;
 			}
 			bool moved = false;
-			MONITORINFO hMonitor = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
-			if (w1.WindowRect.top - hMonitor.work.top < 0)
+			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
+			if (w1.WindowRect.top - monitorInfo.work.top < 0)
 			{
-				WindowHelper.SetWindowPos(new IntPtr(wh), WindowZOrder.HWND_TOP, w1.WindowRect.left, hMonitor.work.top, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
+				WindowHelper.SetWindowPos(new IntPtr(wh), WindowZOrder.HWND_TOP, w1.WindowRect.left, monitorInfo.work.top, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
 				// Re-reads the window after each move because every later check depends on the new
 				// rect.
 				w1 = GetWindowInfo(wh);
@@ -156,27 +156,27 @@ namespace LANNONOR.MultiMonitorManager
 			// Runs after the top clamp and reads the refreshed rect, so a window pushed down to
 			// the work-area top is then checked against the bottom. When the work area is shorter
 			// than 25 pixels, this move can undo the top clamp.
-			if (hMonitor.work.bottom - w1.WindowRect.top < 25)
+			if (monitorInfo.work.bottom - w1.WindowRect.top < 25)
 			{
-				WindowHelper.SetWindowPos(new IntPtr(wh), WindowZOrder.HWND_TOP, w1.WindowRect.left, (hMonitor.work.bottom - 25), 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
+				WindowHelper.SetWindowPos(new IntPtr(wh), WindowZOrder.HWND_TOP, w1.WindowRect.left, (monitorInfo.work.bottom - 25), 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
 				w1 = GetWindowInfo(wh);
 				moved = true;
 			}
 			// Keeps at least 175 pixels of the window inside the work area's left edge. For
 			// example, a 600-wide window with work.left 0 is moved so its left is -425 and its
 			// right is 175.
-			if (w1.WindowRect.right - hMonitor.work.left < 175)
+			if (w1.WindowRect.right - monitorInfo.work.left < 175)
 			{
-				WindowHelper.SetWindowPos(new IntPtr(wh), WindowZOrder.HWND_TOP, hMonitor.work.left - w1.WindowRect.width + 175, w1.WindowRect.top, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
+				WindowHelper.SetWindowPos(new IntPtr(wh), WindowZOrder.HWND_TOP, monitorInfo.work.left - w1.WindowRect.width + 175, w1.WindowRect.top, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
 				w1 = GetWindowInfo(wh);
 				moved = true;
 			}
 			// Runs last, so a window narrower than the work area by less than 250 pixels that was
 			// pushed right by the left check can be pulled back left here. The final position
 			// always leaves 75 pixels from the left edge visible.
-			if (hMonitor.work.right - w1.WindowRect.left < 75)
+			if (monitorInfo.work.right - w1.WindowRect.left < 75)
 			{
-				WindowHelper.SetWindowPos(new IntPtr(wh), WindowZOrder.HWND_TOP, (hMonitor.work.right - 75), w1.WindowRect.top, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
+				WindowHelper.SetWindowPos(new IntPtr(wh), WindowZOrder.HWND_TOP, (monitorInfo.work.right - 75), w1.WindowRect.top, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
 				w1 = GetWindowInfo(wh);
 				moved = true;
 			}
