@@ -97,7 +97,7 @@ namespace LANNONOR.MultiMonitorManager
 			if (w1 == null)
 				return;
 			// Uses the monitor of the first window and moves the second window onto it.
-			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
+			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
 			MonitorHelper.ClipOrCenterWindowToMonitor((IntPtr)Window2hwnd, monitorInfo, 1u);
 		}
 		public void TopLeftWindowInMonitor(int Window1Hwnd, int Window2hwnd, int Offset = 0)
@@ -106,7 +106,7 @@ namespace LANNONOR.MultiMonitorManager
 			IMainWindowProcess w1 = mm.GetWindowInfo(Window1Hwnd);
 			if (w1 == null)
 				return;
-			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
+			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
 			WindowHelper.SetWindowPos(new IntPtr(Window2hwnd), WindowZOrder.HWND_TOP, monitorInfo.work.left + Offset, monitorInfo.work.top + Offset, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
 		}
 		public void BottomRightWindowInMonitor(int Window1Hwnd, int Window2Hwnd, int Offset = 0)
@@ -116,7 +116,7 @@ namespace LANNONOR.MultiMonitorManager
 			IMainWindowProcess w2 = mm.GetWindowInfo(Window2Hwnd);
 			if (w1 == null || w2 == null)
 				return;
-			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
+			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
 			// The offset keeps the window's bottom-right corner that many pixels in from the work
 			// area's bottom-right corner. The window's size is unchanged.
 			WindowHelper.SetWindowPos(new IntPtr(Window2Hwnd), WindowZOrder.HWND_TOP, (monitorInfo.work.left + monitorInfo.work.width) - w2.WindowRect.width - Offset, (monitorInfo.work.top + monitorInfo.work.height) - w2.WindowRect.height - Offset, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
@@ -127,7 +127,7 @@ namespace LANNONOR.MultiMonitorManager
 			IMainWindowProcess w1 = mm.GetWindowInfo(Window1Hwnd);
 			if (w1 == null)
 				return;
-			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
+			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
 			// Left and Top are measured from the work-area corner, not from the virtual screen.
 			WindowHelper.SetWindowPos(new IntPtr(Window2hwnd), WindowZOrder.HWND_TOP, monitorInfo.work.left + Left, monitorInfo.work.top + Top, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
 		}
@@ -142,7 +142,7 @@ namespace LANNONOR.MultiMonitorManager
 				return false;
 			}
 			bool moved = false;
-			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => (IntPtr)x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
+			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
 			if (w1.WindowRect.top - monitorInfo.work.top < 0)
 			{
 				WindowHelper.SetWindowPos(new IntPtr(wh), WindowZOrder.HWND_TOP, w1.WindowRect.left, monitorInfo.work.top, 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);
