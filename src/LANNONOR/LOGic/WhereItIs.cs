@@ -154,7 +154,7 @@ namespace LANNONOR.LOGic
             double dlon = LonThereRadians - LonHereRadians;
             double y = Math.Sin(dlon) * Math.Cos(LatThereRadians);
             double x = Math.Cos(LatHereRadians) * Math.Sin(LatThereRadians) - Math.Sin(LatHereRadians) * Math.Cos(LatThereRadians) * Math.Cos(dlon);
-            double brng = Math.Atan2(y, x) / Constants.RadPerDeg; ;
+            double brng = Math.Atan2(y, x) / Constants.RadPerDeg;
 
             // Only negative results need shifting; atan2 never returns more than 180°, so
             // positives are already in range.
