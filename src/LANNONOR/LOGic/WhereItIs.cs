@@ -89,7 +89,7 @@ namespace LANNONOR.LOGic
                 string[] cards = { "N", "NE", "E", "SE", "S", "SW", "W", "NW", "N" };
                 // Bearing 0..360 is scaled onto 8 sectors and shifted half a sector so each name
                 // covers ±22.5°; e.g. 350° gives 8.28, index 8, the second "N" entry that wraps
-                // north. A bearing of 360 or more would index past the array.
+                // north.
                 double card = (Bearing / 360.0) * (cards.Length - 1) + 0.5;
                 return cards[(int)card];
             }
@@ -154,7 +154,7 @@ namespace LANNONOR.LOGic
             double dlon = LonThereRadians - LonHereRadians;
             double y = Math.Sin(dlon) * Math.Cos(LatThereRadians);
             double x = Math.Cos(LatHereRadians) * Math.Sin(LatThereRadians) - Math.Sin(LatHereRadians) * Math.Cos(LatThereRadians) * Math.Cos(dlon);
-            double brng = Math.Atan2(y, x) / Constants.RadPerDeg; ;
+            double brng = Math.Atan2(y, x) / Constants.RadPerDeg;
 
             // Only negative results need shifting; atan2 never returns more than 180°, so
             // positives are already in range.
