@@ -80,26 +80,26 @@ namespace LANNONOR.LOGic.WorldMap
             // it must run after all three boxes are loaded.
             DrawSpots_Click(null, null);
 
-            maxSpots.Value = (decimal)c.MaxSpots;
+            maxSpots.Value = c.MaxSpots;
             spotColor.Color = c.spotColor;
             spotByColor.Color = c.spotByColor;
             spotColor.ResetColor = defaultMapConfig.spotColor;
             spotByColor.ResetColor = defaultMapConfig.spotByColor;
             spotConnectingColor.Color = c.spotConnectingLineColor;
             spotConnectingColor.ResetColor = defaultMapConfig.spotConnectingLineColor;
-            spotConnectingLineWeight.Value = (decimal)c.spotConnectingLineWeight;
+            spotConnectingLineWeight.Value = c.spotConnectingLineWeight;
 
-            LatLonWeight.Value = (decimal)c.LatLonWeight;
+            LatLonWeight.Value = c.LatLonWeight;
             latLonColor.Color = c.LatLonColor;
             latLonColor.ResetColor = defaultMapConfig.LatLonColor;
 
             equatorPrimeColor.Color = c.EquatorPrimeColor;
             equatorPrimeColor.ResetColor = defaultMapConfig.EquatorPrimeColor;
-            equatorPrimeWeight.Value = (decimal)c.EquatorPrimeWeight;
+            equatorPrimeWeight.Value = c.EquatorPrimeWeight;
 
             destinationLineColor.Color = c.DestinationLineColor;
             destinationLineColor.ResetColor = defaultMapConfig.DestinationLineColor;
-            destinationLineWeight.Value = (decimal)c.DestinationLineWeight;
+            destinationLineWeight.Value = c.DestinationLineWeight;
 
             LatLon ll = ((MainForm)Owner)._destination;
             ll.Lat = 160;  //  Don't see a destination point on the map
@@ -164,7 +164,7 @@ namespace LANNONOR.LOGic.WorldMap
             if (spnMaxDx.Changed)
             {
                 updateKM(spnMaxDx.Value);
-                c.MaxDx = (float)(decimal)spnMaxDx.Value;
+                c.MaxDx = (float)spnMaxDx.Value;
                 mapfeature_Click(null, null);
             }
         }
@@ -185,7 +185,7 @@ namespace LANNONOR.LOGic.WorldMap
                 spnMaxDx.Value = val;
                 // The km box is recomputed from the clamped miles so the two boxes agree.
                 updateKM(spnMaxDx.Value);
-                c.MaxDx = (float)(decimal)val;
+                c.MaxDx = (float)val;
                 mapfeature_Click(null, null);
             }
         }
@@ -282,13 +282,13 @@ namespace LANNONOR.LOGic.WorldMap
 
         private void equatorPrimeColor_ResetClicked(object sender, EventArgs e)
         {
-            LatLonWeight.Value = (decimal)new MapConfig().LatLonWeight;
+            LatLonWeight.Value = new MapConfig().LatLonWeight;
         }
 
 
         private void equatorPrimeColor_ResetClicked_1(object sender, EventArgs e)
         {
-            equatorPrimeWeight.Value = (decimal)new MapConfig().EquatorPrimeWeight;
+            equatorPrimeWeight.Value = new MapConfig().EquatorPrimeWeight;
             needToRedrawMap = true;
         }
 
@@ -297,12 +297,12 @@ namespace LANNONOR.LOGic.WorldMap
         /// </summary>
         private void spotConnectingColor_ResetClicked(object sender, EventArgs e)
         {
-            spotConnectingLineWeight.Value = (decimal)new MapConfig().spotConnectingLineWeight;
+            spotConnectingLineWeight.Value = new MapConfig().spotConnectingLineWeight;
         }
 
         private void latLonColor_ResetClicked(object sender, EventArgs e)
         {
-            LatLonWeight.Value = (decimal)new MapConfig().LatLonWeight;
+            LatLonWeight.Value = new MapConfig().LatLonWeight;
             needToRedrawMap = true;
         }
 
@@ -568,7 +568,7 @@ namespace LANNONOR.LOGic.WorldMap
             if (ActiveControl == spnMaxDx)  // Human changed it ... not just some program code that moved map
             {
                 spnMaxDxKM.Value = spnMaxDx.Value * (decimal)LANNONOR.Constants.KM_PER_MI;
-                c.MaxDx = (float)(decimal)spnMaxDx.Value;
+                c.MaxDx = (float)spnMaxDx.Value;
                 needToRedrawMap = true;
             }
         }

@@ -184,7 +184,7 @@ namespace LANNONOR.LOGic.WorldMap
             {
                 // Map units are miles; e.g. width 1000 px and MaxDx 12500 gives 0.04 px per mile.
                 // The negative Y scale puts north at the top.
-                float scale = (float)(myConfig.mapPixelWidth / (myConfig.MaxDx*2));
+                float scale = myConfig.mapPixelWidth / (myConfig.MaxDx*2);
                 g.ScaleTransform(scale, -scale);
                 // Applied after the scale, this moves home (0,0) to the middle of the bitmap.
                 g.TranslateTransform(myConfig.MaxDx, -myConfig.MaxDx);
@@ -193,7 +193,7 @@ namespace LANNONOR.LOGic.WorldMap
             {
                 // Cylindrical mode uses an 800-unit wide space with its origin moved to the
                 // middle.
-                float scale = (float)(myConfig.mapPixelWidth / 800F);
+                float scale = myConfig.mapPixelWidth / 800F;
                 g.ScaleTransform(scale, scale);
                 g.TranslateTransform(400, 400);
             }
@@ -225,7 +225,7 @@ namespace LANNONOR.LOGic.WorldMap
             {
                 // Widths are in miles, so multiplying by milesPerMapPixel gives a line
                 // LatLonWeight pixels wide whatever the map size.
-                using (Pen p = new Pen(myConfig.LatLonColor, (float)myConfig.LatLonWeight * milesPerMapPixel))  // width 1 pixel
+                using (Pen p = new Pen(myConfig.LatLonColor, myConfig.LatLonWeight * milesPerMapPixel))  // width 1 pixel
                 {
                     for (float i = -75.0F; i <= 75; i += 15)
                         g.DrawPath(p, PlotClosedCurve(LatLonGrid.LatLine(i)));
@@ -235,8 +235,8 @@ namespace LANNONOR.LOGic.WorldMap
                         g.DrawPath(p, PlotCurve(LatLonGrid.LonLine(i)));
                 }
             }
-            Pen pen1 = new Pen(myConfig.EquatorPrimeColor, (float)myConfig.EquatorPrimeWeight * milesPerMapPixel),
-                pen2 = new Pen(myConfig.LatLonColor, (float)myConfig.LatLonWeight * milesPerMapPixel);
+            Pen pen1 = new Pen(myConfig.EquatorPrimeColor, myConfig.EquatorPrimeWeight * milesPerMapPixel),
+                pen2 = new Pen(myConfig.LatLonColor, myConfig.LatLonWeight * milesPerMapPixel);
             if (myConfig.DrawLatLonLines)
             {
                 // Draw 180/-180 meridian
@@ -358,8 +358,8 @@ namespace LANNONOR.LOGic.WorldMap
                 if (thisMinLat > 1000)
                 {
                     DrawObject(LastRecIsHeader, isPolygon, ref myPoints, ref g, fillColor, myBrush, myPen, fxlast, fylast, minDX);
-                    fxlast = (float)fx;
-                    fylast = (float)fy;
+                    fxlast = fx;
+                    fylast = fy;
                     myPoints.Clear();
                     myPoints.Add(new PointF(fx, fy));
                     LastRecIsHeader = true;
@@ -540,7 +540,7 @@ namespace LANNONOR.LOGic.WorldMap
             gg.SmoothingMode = SmoothingMode.AntiAlias;
             // set space to match the map space
             // scale and translate
-            float scale = (float)(myConfig.mapPixelWidth / (myConfig.MaxDx * 2));
+            float scale = myConfig.mapPixelWidth / (myConfig.MaxDx * 2);
             gg.ScaleTransform(scale, -scale);
             gg.TranslateTransform(myConfig.MaxDx, -myConfig.MaxDx);
 
@@ -791,7 +791,7 @@ namespace LANNONOR.LOGic.WorldMap
             // home.
             if (_destination.Lat >= -90)
             {
-                Pen p2 = new Pen(myConfig.DestinationLineColor, (float)myConfig.DestinationLineWeight);
+                Pen p2 = new Pen(myConfig.DestinationLineColor, myConfig.DestinationLineWeight);
                 p2.EndCap = LineCap.RoundAnchor;
                 e.Graphics.DrawLine(p2, new System.Drawing.Point(picture1.Width/2, picture1.Height/2), LatLontoScreenPixels(_destination));
                 p2.Dispose();
