@@ -210,8 +210,7 @@ namespace LANNONOR.LOGic.WorldMap
                 {
                     // LatLon is copied out, changed and written back whole, which suggests a value
                     // type whose fields cannot be set in place.
-                    LatLon temp; // the form's destination
-                    temp = _formRef._destination;
+                    LatLon temp = _formRef._destination; // the form's destination
                     temp.Lat = lat;
                     temp.Lon = lon;
                     _formRef._destination = temp;

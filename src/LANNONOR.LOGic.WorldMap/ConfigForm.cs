@@ -39,7 +39,6 @@ namespace LANNONOR.LOGic.WorldMap
             // c is the owner's live config object, not a copy. Every assignment to c below shows
             // on the map at once.
             c = ((MainForm)Owner).myConfig;
-            cHold = new MapConfig();
             // cHold is the snapshot Cancel restores. It must be taken before any control is
             // loaded, because loading fires handlers that write into c.
             cHold = (MapConfig)c.Copy();
@@ -426,8 +425,7 @@ namespace LANNONOR.LOGic.WorldMap
         {
             while (true)
             {
-                int? testSpotKey;
-                testSpotKey = null;
+                int? testSpotKey = null;
 
                 // The loop stops at the first match because the removal happens outside the
                 // foreach.

@@ -30,11 +30,8 @@ namespace LANNONOR.LOGic.WorldMap
     {
       get
       {
-        TimeSpan simpleDate = new TimeSpan();
-        simpleDate = UTC - new System.DateTime(UTC.Year, 1, 1);
-        double sunLat;
-        sunLat = 23 * Math.Sin(((simpleDate.TotalDays - 80) * Math.PI / 182.5));
-        return sunLat;
+        TimeSpan simpleDate = UTC - new System.DateTime(UTC.Year, 1, 1);
+        return 23 * Math.Sin(((simpleDate.TotalDays - 80) * Math.PI / 182.5));
       }
     }
 
@@ -90,8 +87,7 @@ namespace LANNONOR.LOGic.WorldMap
       
       while (Index < NumOfPoints)
       {
-        LatLon latLon = calcGrayLineCoord.Calc(Angle);
-        LatLonArr[Index] = new LatLon(latLon.Lat, latLon.Lon);
+        LatLonArr[Index] = calcGrayLineCoord.Calc(Angle);
         ++Index;
         Angle += AngleStep;
       }

@@ -159,7 +159,6 @@ namespace LANNONOR.LOGic.WorldMap
                 gd.Dispose();
                 Cache.Dispose();
             picture1.Image = displayBuffer;
-            backgroundBuffer = new Bitmap(myConfig.mapPixelWidth, myConfig.mapPixelHeight);
             // backgroundBuffer keeps the map without the sun or grayline; DrawSun copies it each
             // time so old shading never piles up on the image.
             backgroundBuffer = (Bitmap)displayBuffer.Clone();
@@ -578,7 +577,6 @@ namespace LANNONOR.LOGic.WorldMap
             }
             grayline.Dispose();
             gg.Dispose();
-            gg = null;
             picture1.Image = displayBuffer;
             if (suntimer.Enabled == false && !lForceDraw)
                 suntimer.Enabled = true;
@@ -858,8 +856,7 @@ namespace LANNONOR.LOGic.WorldMap
             timer1.Stop();
 
             picture1.SuspendLayout();
-            spotRec ss = new spotRec();
-            ss = sr.Copy();
+            spotRec ss = sr.Copy();
             Point pt = LatLontoScreenPixels(ss.Lat, ss.Lon);
             ss.spotRef = new spot();
             ss.spotRef.Visible = myConfig.DrawSpots;
