@@ -211,7 +211,7 @@ namespace LANNONOR.LOGic.WorldMap
             // This value must stay within spnMaxDx.Maximum (12438), or the assignment throws.
             spnMaxDx.Value = 12437.565315562m;
             updateKM(spnMaxDx.Value);
-            c.MaxDx = (float)12437.565;
+            c.MaxDx = (float)Constants.MAX_RADIUS;
             mapfeature_Click(null, null);
         }
 

@@ -201,7 +201,7 @@ namespace LANNONOR.LOGic.WorldMap
             GraphicsPath gp = new GraphicsPath();
             // Radius is Earth radius times pi, the distance to the antipode, less the margin; the
             // negative height matches the flipped Y axis.
-            gp.AddEllipse(-12437.565F + mapMargin,12437.565F - mapMargin, 24875.13F - mapMargin * 2, -24875.13F + mapMargin * 2);
+            gp.AddEllipse(-(float)Constants.MAX_RADIUS + mapMargin,(float)Constants.MAX_RADIUS - mapMargin, (float)Constants.MAX_RADIUS * 2 - mapMargin * 2, -(float)Constants.MAX_RADIUS * 2 + mapMargin * 2);
             using (Brush b = new SolidBrush(myConfig.waterFillColor))
                 g.FillPath(b, gp);
             drawMapData("pborder.pnt",   ref g, myConfig.countryBorderColor, myConfig.landFillColor);
@@ -416,7 +416,7 @@ namespace LANNONOR.LOGic.WorldMap
                                 {
                                     // Same disc as the water circle in DrawMap, shrunk by another
                                     // 75 map units so the fill stays inside the grey border.
-                                    cutout.AddEllipse(-12437.565F + mapMargin+75,12437.565F - mapMargin-75, (float)(12437.565315561991 - (mapMargin+75)) * 2, (float)(-12437.565315561991 + (mapMargin+75)) * 2);
+                                    cutout.AddEllipse(-(float)Constants.MAX_RADIUS + mapMargin+75,(float)Constants.MAX_RADIUS - mapMargin-75, (float)(Constants.MAX_RADIUS - (mapMargin+75)) * 2, (float)(-Constants.MAX_RADIUS + (mapMargin+75)) * 2);
                                     using (Region r = new Region(gp))
                                     {
                                         g.SetClip(r, CombineMode.Exclude);
@@ -560,7 +560,7 @@ namespace LANNONOR.LOGic.WorldMap
             {
                 using (GraphicsPath darkArea = new GraphicsPath())
                 {
-                    darkArea.AddEllipse(-12437.565F + mapMargin + 75, 12437.565F - mapMargin - 75, (float)(12437.565315561991 - mapMargin - 75) * 2, (float)(-12437.565315561991 + mapMargin + 75) * 2);
+                    darkArea.AddEllipse(-(float)Constants.MAX_RADIUS + mapMargin + 75, (float)Constants.MAX_RADIUS - mapMargin - 75, (float)(Constants.MAX_RADIUS - mapMargin - 75) * 2, (float)(-Constants.MAX_RADIUS + mapMargin + 75) * 2);
                     using (Region r = new Region(PlotClosedCurve(sun.GrayLine())))
                     {
                         gg.SetClip(r, CombineMode.Exclude);
@@ -607,7 +607,7 @@ namespace LANNONOR.LOGic.WorldMap
             int Brg = (int)mod((Math.Atan2(dx, dy) / (Math.PI / 180)),360);
             // Beyond the antipode distance the pointer is off the globe, so the readouts are not
             // updated.
-            if (dxy <= 12437.565315561991)
+            if (dxy <= Constants.MAX_RADIUS)
             {
                 if (myConfig.DXInKM)
                     dxy *= LANNONOR.Constants.KM_PER_MI;

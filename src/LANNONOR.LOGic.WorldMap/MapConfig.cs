@@ -21,7 +21,7 @@ namespace LANNONOR.LOGic.WorldMap
     /// Half the earth's circumference in km, the farthest possible distance; matches
     /// Constants.MAX_RADIUS.
     /// </summary>
-    float _MaxDx = 12437.565f;
+    float _MaxDx = (float)Constants.MAX_RADIUS;
     public bool DrawSun = true;
 
     public Color EquatorPrimeColor = Color.FromArgb(100, 96, 96, 96);
