@@ -208,8 +208,7 @@ namespace LANNONOR.LOGic.WorldMap
             {
                 _formRef.BeginInvoke(new delNoParms(delegate()
                 {
-                    // LatLon is copied out, changed and written back whole, which suggests a value
-                    // type whose fields cannot be set in place.
+                    // LatLon is a struct, so it is copied out, changed and written back whole.
                     LatLon temp = _formRef._destination; // the form's destination
                     temp.Lat = lat;
                     temp.Lon = lon;

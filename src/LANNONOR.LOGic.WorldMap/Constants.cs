@@ -8,7 +8,7 @@ namespace LANNONOR.LOGic.WorldMap
   {
     #region public fields
     /// <summary>
-    /// Largest great-circle distance in km, half the circumference.
+    /// Largest great-circle distance in miles, half the circumference.
     /// </summary>
     public const double MAX_RADIUS = 12437.565315561991d;
     public const int mapPixelWidth = 1280;

@@ -18,8 +18,7 @@ namespace LANNONOR.LOGic.WorldMap
     public double LatHere = 33.0;
     public double LonHere = -84.179;
     /// <summary>
-    /// Half the earth's circumference in km, the farthest possible distance; matches
-    /// Constants.MAX_RADIUS.
+    /// Half the earth's circumference in miles, the farthest possible distance.
     /// </summary>
     float _MaxDx = (float)Constants.MAX_RADIUS;
     public bool DrawSun = true;
