@@ -340,7 +340,7 @@ namespace LANNONOR.LOGic.WorldMap
             this.lblCurrentBand.Size = new System.Drawing.Size(67, 13);
             this.lblCurrentBand.TabIndex = 24;
             this.lblCurrentBand.Text = "current band";
-            this.lblCurrentBand.Click += new System.EventHandler(this.label9_Click);
+            this.lblCurrentBand.Click += new System.EventHandler(this.lblCurrentBand_Click);
             // 
             // chkShowCurrentBandOnly
             // 

@@ -625,7 +625,7 @@ namespace LANNONOR.LOGic.WorldMap
             ((MainForm)Owner).picture1.Invalidate();
         }
 
-        private void label9_Click(object sender, EventArgs e)
+        private void lblCurrentBand_Click(object sender, EventArgs e)
         {
 
         }

@@ -333,7 +333,7 @@ namespace LANNONOR.LOGic.WorldMap
 
                 // code decides the record's role: above 1000 starts a new object, 0 to 1000 is a
                 // point to plot, below 0 is read but not added.
-                Int16 thisMinLat = prec.code;
+                Int16 code = prec.code;
                 prec.SetLatLon();
 
                 switch (myConfig.Projection)
@@ -354,7 +354,7 @@ namespace LANNONOR.LOGic.WorldMap
 
                 // A header record closes the previous object, draws it, and becomes the first
                 // point of the next one.
-                if (thisMinLat > 1000)
+                if (code > 1000)
                 {
                     DrawObject(LastRecIsHeader, isPolygon, ref myPoints, ref g, fillColor, myBrush, myPen, fxlast, fylast, minDX);
                     fxlast = fx;
@@ -369,7 +369,7 @@ namespace LANNONOR.LOGic.WorldMap
                 else
                 {
                     minDX = Math.Min(minDX,w.DXMiles);
-                    if (thisMinLat >= 0)
+                    if (code >= 0)
                     {
                         // skip points that wrap at 90 deg
                         if (!(myConfig.Projection == "C" && ((prec.lon > 90 && lastrec.lon < -90) || (prec.lon < -90 && lastrec.lon > 90))))
@@ -909,8 +909,8 @@ namespace LANNONOR.LOGic.WorldMap
             if (myConfig.SetRig == true)
             {
                 // The spot's Key is used to find its record in spotQueue.
-                spotRec foo = spotQueue[((spot)sender).Key];
-                _Callback.setRig(foo.Freq, foo.FreqTX, foo.ActualMode.Trim());
+                spotRec sr = spotQueue[((spot)sender).Key];
+                _Callback.setRig(sr.Freq, sr.FreqTX, sr.ActualMode.Trim());
             }
             picture1_MouseUp(sender, e);
         }
@@ -1002,10 +1002,10 @@ namespace LANNONOR.LOGic.WorldMap
                 // picture.
                 foreach (KeyValuePair<int,spotRec> kvp in spotQueue)
                 {
-                    spotRec foo = spotQueue[kvp.Key];
-                    picture1.Controls.Remove(foo.spotRef);
-                    if (foo.spotByRef!=null)
-                        picture1.Controls.Remove(foo.spotByRef);
+                    spotRec sr = spotQueue[kvp.Key];
+                    picture1.Controls.Remove(sr.spotRef);
+                    if (sr.spotByRef!=null)
+                        picture1.Controls.Remove(sr.spotByRef);
                 }
                 spotQueue.Clear();
                 picture1.Invalidate();
