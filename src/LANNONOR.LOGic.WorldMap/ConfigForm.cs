@@ -39,7 +39,6 @@ namespace LANNONOR.LOGic.WorldMap
             // c is the owner's live config object, not a copy. Every assignment to c below shows
             // on the map at once.
             c = ((MainForm)Owner).myConfig;
-            cHold = new MapConfig();
             // cHold is the snapshot Cancel restores. It must be taken before any control is
             // loaded, because loading fires handlers that write into c.
             cHold = (MapConfig)c.Copy();
@@ -80,26 +79,26 @@ namespace LANNONOR.LOGic.WorldMap
             // it must run after all three boxes are loaded.
             DrawSpots_Click(null, null);
 
-            maxSpots.Value = (decimal)c.MaxSpots;
+            maxSpots.Value = c.MaxSpots;
             spotColor.Color = c.spotColor;
             spotByColor.Color = c.spotByColor;
             spotColor.ResetColor = defaultMapConfig.spotColor;
             spotByColor.ResetColor = defaultMapConfig.spotByColor;
             spotConnectingColor.Color = c.spotConnectingLineColor;
             spotConnectingColor.ResetColor = defaultMapConfig.spotConnectingLineColor;
-            spotConnectingLineWeight.Value = (decimal)c.spotConnectingLineWeight;
+            spotConnectingLineWeight.Value = c.spotConnectingLineWeight;
 
-            LatLonWeight.Value = (decimal)c.LatLonWeight;
+            LatLonWeight.Value = c.LatLonWeight;
             latLonColor.Color = c.LatLonColor;
             latLonColor.ResetColor = defaultMapConfig.LatLonColor;
 
             equatorPrimeColor.Color = c.EquatorPrimeColor;
             equatorPrimeColor.ResetColor = defaultMapConfig.EquatorPrimeColor;
-            equatorPrimeWeight.Value = (decimal)c.EquatorPrimeWeight;
+            equatorPrimeWeight.Value = c.EquatorPrimeWeight;
 
             destinationLineColor.Color = c.DestinationLineColor;
             destinationLineColor.ResetColor = defaultMapConfig.DestinationLineColor;
-            destinationLineWeight.Value = (decimal)c.DestinationLineWeight;
+            destinationLineWeight.Value = c.DestinationLineWeight;
 
             LatLon ll = ((MainForm)Owner)._destination;
             ll.Lat = 160;  //  Don't see a destination point on the map
@@ -164,7 +163,7 @@ namespace LANNONOR.LOGic.WorldMap
             if (spnMaxDx.Changed)
             {
                 updateKM(spnMaxDx.Value);
-                c.MaxDx = (float)(decimal)spnMaxDx.Value;
+                c.MaxDx = (float)spnMaxDx.Value;
                 mapfeature_Click(null, null);
             }
         }
@@ -185,7 +184,7 @@ namespace LANNONOR.LOGic.WorldMap
                 spnMaxDx.Value = val;
                 // The km box is recomputed from the clamped miles so the two boxes agree.
                 updateKM(spnMaxDx.Value);
-                c.MaxDx = (float)(decimal)val;
+                c.MaxDx = (float)val;
                 mapfeature_Click(null, null);
             }
         }
@@ -212,7 +211,7 @@ namespace LANNONOR.LOGic.WorldMap
             // This value must stay within spnMaxDx.Maximum (12438), or the assignment throws.
             spnMaxDx.Value = 12437.565315562m;
             updateKM(spnMaxDx.Value);
-            c.MaxDx = (float)12437.565;
+            c.MaxDx = (float)Constants.MAX_RADIUS;
             mapfeature_Click(null, null);
         }
 
@@ -282,13 +281,13 @@ namespace LANNONOR.LOGic.WorldMap
 
         private void equatorPrimeColor_ResetClicked(object sender, EventArgs e)
         {
-            LatLonWeight.Value = (decimal)new MapConfig().LatLonWeight;
+            LatLonWeight.Value = new MapConfig().LatLonWeight;
         }
 
 
         private void equatorPrimeColor_ResetClicked_1(object sender, EventArgs e)
         {
-            equatorPrimeWeight.Value = (decimal)new MapConfig().EquatorPrimeWeight;
+            equatorPrimeWeight.Value = new MapConfig().EquatorPrimeWeight;
             needToRedrawMap = true;
         }
 
@@ -297,12 +296,12 @@ namespace LANNONOR.LOGic.WorldMap
         /// </summary>
         private void spotConnectingColor_ResetClicked(object sender, EventArgs e)
         {
-            spotConnectingLineWeight.Value = (decimal)new MapConfig().spotConnectingLineWeight;
+            spotConnectingLineWeight.Value = new MapConfig().spotConnectingLineWeight;
         }
 
         private void latLonColor_ResetClicked(object sender, EventArgs e)
         {
-            LatLonWeight.Value = (decimal)new MapConfig().LatLonWeight;
+            LatLonWeight.Value = new MapConfig().LatLonWeight;
             needToRedrawMap = true;
         }
 
@@ -426,8 +425,7 @@ namespace LANNONOR.LOGic.WorldMap
         {
             while (true)
             {
-                int? testSpotKey;
-                testSpotKey = null;
+                int? testSpotKey = null;
 
                 // The loop stops at the first match because the removal happens outside the
                 // foreach.
@@ -568,7 +566,7 @@ namespace LANNONOR.LOGic.WorldMap
             if (ActiveControl == spnMaxDx)  // Human changed it ... not just some program code that moved map
             {
                 spnMaxDxKM.Value = spnMaxDx.Value * (decimal)LANNONOR.Constants.KM_PER_MI;
-                c.MaxDx = (float)(decimal)spnMaxDx.Value;
+                c.MaxDx = (float)spnMaxDx.Value;
                 needToRedrawMap = true;
             }
         }
@@ -627,7 +625,7 @@ namespace LANNONOR.LOGic.WorldMap
             ((MainForm)Owner).picture1.Invalidate();
         }
 
-        private void label9_Click(object sender, EventArgs e)
+        private void lblCurrentBand_Click(object sender, EventArgs e)
         {
 
         }

@@ -159,7 +159,6 @@ namespace LANNONOR.LOGic.WorldMap
                 gd.Dispose();
                 Cache.Dispose();
             picture1.Image = displayBuffer;
-            backgroundBuffer = new Bitmap(myConfig.mapPixelWidth, myConfig.mapPixelHeight);
             // backgroundBuffer keeps the map without the sun or grayline; DrawSun copies it each
             // time so old shading never piles up on the image.
             backgroundBuffer = (Bitmap)displayBuffer.Clone();
@@ -184,7 +183,7 @@ namespace LANNONOR.LOGic.WorldMap
             {
                 // Map units are miles; e.g. width 1000 px and MaxDx 12500 gives 0.04 px per mile.
                 // The negative Y scale puts north at the top.
-                float scale = (float)(myConfig.mapPixelWidth / (myConfig.MaxDx*2));
+                float scale = myConfig.mapPixelWidth / (myConfig.MaxDx*2);
                 g.ScaleTransform(scale, -scale);
                 // Applied after the scale, this moves home (0,0) to the middle of the bitmap.
                 g.TranslateTransform(myConfig.MaxDx, -myConfig.MaxDx);
@@ -193,7 +192,7 @@ namespace LANNONOR.LOGic.WorldMap
             {
                 // Cylindrical mode uses an 800-unit wide space with its origin moved to the
                 // middle.
-                float scale = (float)(myConfig.mapPixelWidth / 800F);
+                float scale = myConfig.mapPixelWidth / 800F;
                 g.ScaleTransform(scale, scale);
                 g.TranslateTransform(400, 400);
             }
@@ -202,7 +201,7 @@ namespace LANNONOR.LOGic.WorldMap
             GraphicsPath gp = new GraphicsPath();
             // Radius is Earth radius times pi, the distance to the antipode, less the margin; the
             // negative height matches the flipped Y axis.
-            gp.AddEllipse(-12437.565F + mapMargin,12437.565F - mapMargin, 24875.13F - mapMargin * 2, -24875.13F + mapMargin * 2);
+            gp.AddEllipse(-(float)Constants.MAX_RADIUS + mapMargin,(float)Constants.MAX_RADIUS - mapMargin, (float)Constants.MAX_RADIUS * 2 - mapMargin * 2, -(float)Constants.MAX_RADIUS * 2 + mapMargin * 2);
             using (Brush b = new SolidBrush(myConfig.waterFillColor))
                 g.FillPath(b, gp);
             drawMapData("pborder.pnt",   ref g, myConfig.countryBorderColor, myConfig.landFillColor);
@@ -225,7 +224,7 @@ namespace LANNONOR.LOGic.WorldMap
             {
                 // Widths are in miles, so multiplying by milesPerMapPixel gives a line
                 // LatLonWeight pixels wide whatever the map size.
-                using (Pen p = new Pen(myConfig.LatLonColor, (float)myConfig.LatLonWeight * milesPerMapPixel))  // width 1 pixel
+                using (Pen p = new Pen(myConfig.LatLonColor, myConfig.LatLonWeight * milesPerMapPixel))  // width 1 pixel
                 {
                     for (float i = -75.0F; i <= 75; i += 15)
                         g.DrawPath(p, PlotClosedCurve(LatLonGrid.LatLine(i)));
@@ -235,8 +234,8 @@ namespace LANNONOR.LOGic.WorldMap
                         g.DrawPath(p, PlotCurve(LatLonGrid.LonLine(i)));
                 }
             }
-            Pen pen1 = new Pen(myConfig.EquatorPrimeColor, (float)myConfig.EquatorPrimeWeight * milesPerMapPixel),
-                pen2 = new Pen(myConfig.LatLonColor, (float)myConfig.LatLonWeight * milesPerMapPixel);
+            Pen pen1 = new Pen(myConfig.EquatorPrimeColor, myConfig.EquatorPrimeWeight * milesPerMapPixel),
+                pen2 = new Pen(myConfig.LatLonColor, myConfig.LatLonWeight * milesPerMapPixel);
             if (myConfig.DrawLatLonLines)
             {
                 // Draw 180/-180 meridian
@@ -334,7 +333,7 @@ namespace LANNONOR.LOGic.WorldMap
 
                 // code decides the record's role: above 1000 starts a new object, 0 to 1000 is a
                 // point to plot, below 0 is read but not added.
-                Int16 thisMinLat = prec.code;
+                Int16 code = prec.code;
                 prec.SetLatLon();
 
                 switch (myConfig.Projection)
@@ -355,11 +354,11 @@ namespace LANNONOR.LOGic.WorldMap
 
                 // A header record closes the previous object, draws it, and becomes the first
                 // point of the next one.
-                if (thisMinLat > 1000)
+                if (code > 1000)
                 {
                     DrawObject(LastRecIsHeader, isPolygon, ref myPoints, ref g, fillColor, myBrush, myPen, fxlast, fylast, minDX);
-                    fxlast = (float)fx;
-                    fylast = (float)fy;
+                    fxlast = fx;
+                    fylast = fy;
                     myPoints.Clear();
                     myPoints.Add(new PointF(fx, fy));
                     LastRecIsHeader = true;
@@ -370,7 +369,7 @@ namespace LANNONOR.LOGic.WorldMap
                 else
                 {
                     minDX = Math.Min(minDX,w.DXMiles);
-                    if (thisMinLat >= 0)
+                    if (code >= 0)
                     {
                         // skip points that wrap at 90 deg
                         if (!(myConfig.Projection == "C" && ((prec.lon > 90 && lastrec.lon < -90) || (prec.lon < -90 && lastrec.lon > 90))))
@@ -417,7 +416,7 @@ namespace LANNONOR.LOGic.WorldMap
                                 {
                                     // Same disc as the water circle in DrawMap, shrunk by another
                                     // 75 map units so the fill stays inside the grey border.
-                                    cutout.AddEllipse(-12437.565F + mapMargin+75,12437.565F - mapMargin-75, (float)(12437.565315561991 - (mapMargin+75)) * 2, (float)(-12437.565315561991 + (mapMargin+75)) * 2);
+                                    cutout.AddEllipse(-(float)Constants.MAX_RADIUS + mapMargin+75,(float)Constants.MAX_RADIUS - mapMargin-75, (float)(Constants.MAX_RADIUS - (mapMargin+75)) * 2, (float)(-Constants.MAX_RADIUS + (mapMargin+75)) * 2);
                                     using (Region r = new Region(gp))
                                     {
                                         g.SetClip(r, CombineMode.Exclude);
@@ -540,7 +539,7 @@ namespace LANNONOR.LOGic.WorldMap
             gg.SmoothingMode = SmoothingMode.AntiAlias;
             // set space to match the map space
             // scale and translate
-            float scale = (float)(myConfig.mapPixelWidth / (myConfig.MaxDx * 2));
+            float scale = myConfig.mapPixelWidth / (myConfig.MaxDx * 2);
             gg.ScaleTransform(scale, -scale);
             gg.TranslateTransform(myConfig.MaxDx, -myConfig.MaxDx);
 
@@ -561,7 +560,7 @@ namespace LANNONOR.LOGic.WorldMap
             {
                 using (GraphicsPath darkArea = new GraphicsPath())
                 {
-                    darkArea.AddEllipse(-12437.565F + mapMargin + 75, 12437.565F - mapMargin - 75, (float)(12437.565315561991 - mapMargin - 75) * 2, (float)(-12437.565315561991 + mapMargin + 75) * 2);
+                    darkArea.AddEllipse(-(float)Constants.MAX_RADIUS + mapMargin + 75, (float)Constants.MAX_RADIUS - mapMargin - 75, (float)(Constants.MAX_RADIUS - mapMargin - 75) * 2, (float)(-Constants.MAX_RADIUS + mapMargin + 75) * 2);
                     using (Region r = new Region(PlotClosedCurve(sun.GrayLine())))
                     {
                         gg.SetClip(r, CombineMode.Exclude);
@@ -578,7 +577,6 @@ namespace LANNONOR.LOGic.WorldMap
             }
             grayline.Dispose();
             gg.Dispose();
-            gg = null;
             picture1.Image = displayBuffer;
             if (suntimer.Enabled == false && !lForceDraw)
                 suntimer.Enabled = true;
@@ -609,7 +607,7 @@ namespace LANNONOR.LOGic.WorldMap
             int Brg = (int)mod((Math.Atan2(dx, dy) / (Math.PI / 180)),360);
             // Beyond the antipode distance the pointer is off the globe, so the readouts are not
             // updated.
-            if (dxy <= 12437.565315561991)
+            if (dxy <= Constants.MAX_RADIUS)
             {
                 if (myConfig.DXInKM)
                     dxy *= LANNONOR.Constants.KM_PER_MI;
@@ -791,7 +789,7 @@ namespace LANNONOR.LOGic.WorldMap
             // home.
             if (_destination.Lat >= -90)
             {
-                Pen p2 = new Pen(myConfig.DestinationLineColor, (float)myConfig.DestinationLineWeight);
+                Pen p2 = new Pen(myConfig.DestinationLineColor, myConfig.DestinationLineWeight);
                 p2.EndCap = LineCap.RoundAnchor;
                 e.Graphics.DrawLine(p2, new System.Drawing.Point(picture1.Width/2, picture1.Height/2), LatLontoScreenPixels(_destination));
                 p2.Dispose();
@@ -858,8 +856,7 @@ namespace LANNONOR.LOGic.WorldMap
             timer1.Stop();
 
             picture1.SuspendLayout();
-            spotRec ss = new spotRec();
-            ss = sr.Copy();
+            spotRec ss = sr.Copy();
             Point pt = LatLontoScreenPixels(ss.Lat, ss.Lon);
             ss.spotRef = new spot();
             ss.spotRef.Visible = myConfig.DrawSpots;
@@ -912,8 +909,8 @@ namespace LANNONOR.LOGic.WorldMap
             if (myConfig.SetRig == true)
             {
                 // The spot's Key is used to find its record in spotQueue.
-                spotRec foo = spotQueue[((spot)sender).Key];
-                _Callback.setRig(foo.Freq, foo.FreqTX, foo.ActualMode.Trim());
+                spotRec sr = spotQueue[((spot)sender).Key];
+                _Callback.setRig(sr.Freq, sr.FreqTX, sr.ActualMode.Trim());
             }
             picture1_MouseUp(sender, e);
         }
@@ -1005,10 +1002,10 @@ namespace LANNONOR.LOGic.WorldMap
                 // picture.
                 foreach (KeyValuePair<int,spotRec> kvp in spotQueue)
                 {
-                    spotRec foo = spotQueue[kvp.Key];
-                    picture1.Controls.Remove(foo.spotRef);
-                    if (foo.spotByRef!=null)
-                        picture1.Controls.Remove(foo.spotByRef);
+                    spotRec sr = spotQueue[kvp.Key];
+                    picture1.Controls.Remove(sr.spotRef);
+                    if (sr.spotByRef!=null)
+                        picture1.Controls.Remove(sr.spotByRef);
                 }
                 spotQueue.Clear();
                 picture1.Invalidate();
