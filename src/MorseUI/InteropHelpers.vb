@@ -7,7 +7,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Registering a user control as an ActiveX control. On Windows this writes the
+''' Stand-in for registering a user control as an ActiveX control. On Windows this writes the
 ''' control's keys under its CLSID in the registry; there is no COM registry under Mono, so both
 ''' calls only report the CLSID that would have been registered or removed.
 ''' </summary>
