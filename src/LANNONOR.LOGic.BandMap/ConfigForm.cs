@@ -32,7 +32,8 @@ namespace LANNONOR.LOGic.BandMap
 
       oldTopMost = callingControl.ParentForm.TopMost;
       chkTopMost.Checked = callingControl.ParentForm.TopMost;
-      // Seconds to minutes: 90 gives 1.5, which fits the one-decimal spinner.
+      // Seconds to minutes: 90 gives 1.5, which fits the one-decimal spinner. Values outside 60 to
+      // 5940 seconds fall outside the spinner's 1 to 99 range, and the assignment then throws.
       spnRetention.Value = (decimal)c.SpotRetentionSeconds / 60;
     }
 

@@ -33,7 +33,8 @@ namespace LANNONOR.LOGic.BandMap
         DataGridViewBarGraphColumn col = (DataGridViewBarGraphColumn)this.OwningColumn;
 
         // Width is value / MaxValue * cell width, minus 6 px. For example, 300 of 600 in a 106 px
-        // cell gives 47 px.
+        // cell gives 47 px. MaxValue must be nonzero, because infinity makes Convert.ToDecimal
+        // throw.
         percent = Convert.ToDecimal(Convert.ToDouble(percent) / col.MaxValue * cellBounds.Width - 4 - 2);
 
         bool overflow = false;

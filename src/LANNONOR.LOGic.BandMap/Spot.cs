@@ -193,7 +193,7 @@ namespace LANNONOR.LOGic.BandMap
     public string SubAward;
     public override int GetHashCode()
     {
-      // XOR of the five field hashes.
+      // XOR of the five field hashes. All five fields must be non-null here.
       return Call.GetHashCode() ^
         Band.GetHashCode() ^
         ActualMode.GetHashCode() ^

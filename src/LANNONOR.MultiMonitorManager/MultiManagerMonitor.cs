@@ -73,7 +73,8 @@ namespace LANNONOR.MultiMonitorManager
                     }
                 }
 			}
-			// The result is the bounding box of all work areas, so gaps between
+			// Throws InvalidOperationException when no monitor was enumerated, because every bound
+			// is still null. The result is the bounding box of all work areas, so gaps between
 			// monitors of unequal size fall inside it.
 			Desktop = new RECTClass() { top = minTop.Value , bottom = maxBottom.Value, left = minLeft.Value, right= maxRight.Value };
 		}
@@ -82,8 +83,8 @@ namespace LANNONOR.MultiMonitorManager
 
 		public IMainWindowProcess GetWindowInfo(int hwnd)
 		{
-			// Returns null when no main window has this handle. The callers below then leave the
-			// windows where they are.
+			// Returns null when no main window has this handle, and throws when several do. The
+			// callers below then leave the windows where they are.
 			return MainWindowProcessHelper.GetMainWindowProcesses().SingleOrDefault(x => x.MainWindowHandle == (IntPtr)hwnd);
 		}
 
@@ -96,7 +97,8 @@ namespace LANNONOR.MultiMonitorManager
 			IMainWindowProcess w1 = w.GetWindowInfo(Window1Hwnd);
 			if (w1 == null)
 				return;
-			// Uses the monitor of the first window and moves the second window onto it.
+			// Uses the monitor of the first window and moves the second window onto it. First
+			// throws when that window's monitor is no longer listed.
 			MONITORINFO monitorInfo = MonitorHelper.GetMonitors().Where(x => x.MonitorHandle == w1.MonitorHandle).First().MonitorInfo;
 			MonitorHelper.ClipOrCenterWindowToMonitor((IntPtr)Window2hwnd, monitorInfo, 1u);
 		}
@@ -152,7 +154,8 @@ namespace LANNONOR.MultiMonitorManager
 				moved = true;
 			}
 			// Runs after the top clamp and reads the refreshed rect, so a window pushed down to
-			// the work-area top is then checked against the bottom.
+			// the work-area top is then checked against the bottom. When the work area is shorter
+			// than 25 pixels, this move can undo the top clamp.
 			if (monitorInfo.work.bottom - w1.WindowRect.top < 25)
 			{
 				WindowHelper.SetWindowPos(new IntPtr(wh), WindowZOrder.HWND_TOP, w1.WindowRect.left, (monitorInfo.work.bottom - 25), 0, 0, WindowsPosition.SWP_NOSIZE | WindowsPosition.SWP_NOZORDER | WindowsPosition.SWP_NOACTIVATE);

@@ -89,7 +89,7 @@ namespace LANNONOR.LOGic
                 string[] cards = { "N", "NE", "E", "SE", "S", "SW", "W", "NW", "N" };
                 // Bearing 0..360 is scaled onto 8 sectors and shifted half a sector so each name
                 // covers ±22.5°; e.g. 350° gives 8.28, index 8, the second "N" entry that wraps
-                // north.
+                // north. A bearing of 360 or more would index past the array.
                 double card = (Bearing / 360.0) * (cards.Length - 1) + 0.5;
                 return cards[(int)card];
             }
